@@ -204,7 +204,7 @@ Public Class Driver
 
         For i = 0 To bytes.Length - 1
           ftBuffer(i + 2) = bytes(i)
-          index += bytes(i)
+          index = CByte((index + CInt(bytes(i))) And &HFF)
         Next
         ftBuffer(i + 2) = index
       Else
@@ -1954,12 +1954,12 @@ Public Class Driver
         End If
         Chk = 17
         ftBuff(1) = CByte(bytesInLine)
-        Chk += CByte(bytesInLine)
+        Chk = CByte((Chk + bytesInLine) And &HFF)
         byteCount = 0
         While byteCount < bytesInLine
           value = bytes(startByte + byteCount)
           ftBuff(byteCount + 2) = value
-          Chk += value
+          Chk = CByte((Chk + CInt(value)) And &HFF)
           byteCount += 1
         End While
         ftBuff(byteCount + 2) = Chk
