@@ -61,21 +61,27 @@ namespace Calbevio.F5E_Analysis
 		}
 
 		/// <summary>
-		/// Draws Header1, Header2, the chart and Footer inside the page margins.
+		/// Draws Header1, Header2, the chart and Footer inside the page margins. The page is drawn
+		/// as a picture at twice the page resolution, so its text and clipping come out as on
+		/// screen.
 		/// </summary>
 		public void PrintPage(PrintPageEventArgs e)
 		{
-			Graphics g = e.Graphics;
 			Rectangle area = e.MarginBounds;
+			using (Bitmap page = new Bitmap(area.Width * 2, area.Height * 2))
+			using (Graphics g = Graphics.FromImage(page))
 			using (Font headerFont = new Font(Font.FontFamily, 14, FontStyle.Bold))
 			{
-				g.DrawString(header1, headerFont, Brushes.Black, area.Left, area.Top);
-				float top = area.Top + headerFont.GetHeight(g) + 2;
-				g.DrawString(header2, Font, Brushes.Black, area.Left, top);
+				g.ScaleTransform(2, 2);
+				g.Clear(Color.White);
+				g.DrawString(header1, headerFont, Brushes.Black, 0, 0);
+				float top = headerFont.GetHeight(g) + 2;
+				g.DrawString(header2, Font, Brushes.Black, 0, top);
 				top += Font.GetHeight(g) + 8;
-				float footerTop = area.Bottom - Font.GetHeight(g);
-				g.DrawString(footer, Font, Brushes.Black, area.Left, footerTop);
-				DrawChart(g, Rectangle.FromLTRB(area.Left, (int)top, area.Right, (int)footerTop - 8));
+				float footerTop = area.Height - Font.GetHeight(g);
+				g.DrawString(footer, Font, Brushes.Black, 0, footerTop);
+				DrawChart(g, Rectangle.FromLTRB(0, (int)top, area.Width, (int)footerTop - 8));
+				e.Graphics.DrawImage(page, area);
 			}
 			e.HasMorePages = false;
 		}

@@ -25,7 +25,7 @@ namespace Calbevio.F5E_Analysis.Properties
 		[UserScopedSetting, DefaultSettingValue("50")] public float MinDew { get { return (float)this["MinDew"]; } set { this["MinDew"] = value; } }
 		[UserScopedSetting, DefaultSettingValue("250")] public float MaxH2O { get { return (float)this["MaxH2O"]; } set { this["MaxH2O"] = value; } }
 		[UserScopedSetting, DefaultSettingValue("-5000")] public float MinH2O { get { return (float)this["MinH2O"]; } set { this["MinH2O"] = value; } }
-		[UserScopedSetting, DefaultSettingValue("True")] public bool PrintOrientationLandscape { get { return (bool)this["PrintOrientationLandscape"]; } set { this["PrintOrientationLandscape"] = value; } }
+		[UserScopedSetting, DefaultSettingValue("False")] public bool PrintOrientationLandscape { get { return (bool)this["PrintOrientationLandscape"]; } set { this["PrintOrientationLandscape"] = value; } }
 		[UserScopedSetting, DefaultSettingValue("50")] public int PrintMarginTop { get { return (int)this["PrintMarginTop"]; } set { this["PrintMarginTop"] = value; } }
 		[UserScopedSetting, DefaultSettingValue("50")] public int PrintMarginLeft { get { return (int)this["PrintMarginLeft"]; } set { this["PrintMarginLeft"] = value; } }
 		[UserScopedSetting, DefaultSettingValue("50")] public int PrintMarginRight { get { return (int)this["PrintMarginRight"]; } set { this["PrintMarginRight"] = value; } }
@@ -74,12 +74,12 @@ namespace Calbevio.F5E_Analysis.Properties
 		[UserScopedSetting, DefaultSettingValue("False")] public bool SS_ShowMaxExt2 { get { return (bool)this["SS_ShowMaxExt2"]; } set { this["SS_ShowMaxExt2"] = value; } }
 		[UserScopedSetting, DefaultSettingValue("True")] public bool SS_ShowAveExt2 { get { return (bool)this["SS_ShowAveExt2"]; } set { this["SS_ShowAveExt2"] = value; } }
 		[UserScopedSetting, DefaultSettingValue("True")] public bool SS_ShowOilImpactor { get { return (bool)this["SS_ShowOilImpactor"]; } set { this["SS_ShowOilImpactor"] = value; } }
-		[UserScopedSetting, DefaultSettingValue("True")] public bool SS_ShowOilTube { get { return (bool)this["SS_ShowOilTube"]; } set { this["SS_ShowOilTube"] = value; } }
-		[UserScopedSetting, DefaultSettingValue("True")] public bool SS_ShowSO2 { get { return (bool)this["SS_ShowSO2"]; } set { this["SS_ShowSO2"] = value; } }
-		[UserScopedSetting, DefaultSettingValue("True")] public bool SS_ShowNOx { get { return (bool)this["SS_ShowNOx"]; } set { this["SS_ShowNOx"] = value; } }
-		[UserScopedSetting, DefaultSettingValue("True")] public bool SS_ShowPoly { get { return (bool)this["SS_ShowPoly"]; } set { this["SS_ShowPoly"] = value; } }
+		[UserScopedSetting, DefaultSettingValue("False")] public bool SS_ShowOilTube { get { return (bool)this["SS_ShowOilTube"]; } set { this["SS_ShowOilTube"] = value; } }
+		[UserScopedSetting, DefaultSettingValue("False")] public bool SS_ShowSO2 { get { return (bool)this["SS_ShowSO2"]; } set { this["SS_ShowSO2"] = value; } }
+		[UserScopedSetting, DefaultSettingValue("False")] public bool SS_ShowNOx { get { return (bool)this["SS_ShowNOx"]; } set { this["SS_ShowNOx"] = value; } }
+		[UserScopedSetting, DefaultSettingValue("False")] public bool SS_ShowPoly { get { return (bool)this["SS_ShowPoly"]; } set { this["SS_ShowPoly"] = value; } }
 		[UserScopedSetting, DefaultSettingValue("True")] public bool SS_ShowOnlineParameters { get { return (bool)this["SS_ShowOnlineParameters"]; } set { this["SS_ShowOnlineParameters"] = value; } }
-		[UserScopedSetting, DefaultSettingValue("True")] public bool SS_ShowPointParameters { get { return (bool)this["SS_ShowPointParameters"]; } set { this["SS_ShowPointParameters"] = value; } }
+		[UserScopedSetting, DefaultSettingValue("False")] public bool SS_ShowPointParameters { get { return (bool)this["SS_ShowPointParameters"]; } set { this["SS_ShowPointParameters"] = value; } }
 		[UserScopedSetting, DefaultSettingValue("False")] public bool SS_ShowFailuresOnly { get { return (bool)this["SS_ShowFailuresOnly"]; } set { this["SS_ShowFailuresOnly"] = value; } }
 		[UserScopedSetting, DefaultSettingValue("True")] public bool SS_IncludeHeadder { get { return (bool)this["SS_IncludeHeadder"]; } set { this["SS_IncludeHeadder"] = value; } }
 		[UserScopedSetting, DefaultSettingValue("False")] public bool SS_Aggregate { get { return (bool)this["SS_Aggregate"]; } set { this["SS_Aggregate"] = value; } }
