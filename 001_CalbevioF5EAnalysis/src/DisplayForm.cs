@@ -254,7 +254,7 @@ namespace Calbevio.F5E_Analysis
             graphParameters.AddParameter(new Parameter(1,  "Maximum Air Temp",     100, 0,   0, "°C",    false, ((MainForm)mainParentForm).SS_ShowMaxAirTemp, 0));
             graphParameters.AddParameter(new Parameter(2,  "Average Air Temp",     100, 0,   0, "°C",    true,  ((MainForm)mainParentForm).SS_ShowAveAirTemp, 0));
             graphParameters.AddParameter(new Parameter(3,  "Minimum Ambient Temp", 100, 0,   0, "°C",    false, ((MainForm)mainParentForm).SS_ShowMinAmbTemp, 0));
-            graphParameters.AddParameter(new Parameter(4,  "Maximum Ambient Temp", 100, 0,   0, "°C",    false, ((MainForm)mainParentForm).SS_ShowMaxAirTemp, 0));
+            graphParameters.AddParameter(new Parameter(4,  "Maximum Ambient Temp", 100, 0,   0, "°C",    false, ((MainForm)mainParentForm).SS_ShowMaxAmbTemp, 0));
             graphParameters.AddParameter(new Parameter(5,  "Average Ambient Temp", 100, 0,   0, "°C",    true,  ((MainForm)mainParentForm).SS_ShowAveAmbTemp, 0));
 
             // Files in mg/m3 use a 0 to 50 range limited by MaxH2O. Dew point files use -80 to 10
@@ -289,8 +289,8 @@ namespace Calbevio.F5E_Analysis
             graphParameters.AddParameter(new Parameter(15, "Minimum CO2",       1000, 0, 0, "ppm", false, ((MainForm)mainParentForm).SS_ShowMinCO2, 4));
             graphParameters.AddParameter(new Parameter(16, "Maximum CO2",       1000, 0, 0, "ppm", false, ((MainForm)mainParentForm).SS_ShowMaxCO2, 4));
             graphParameters.AddParameter(new Parameter(17, "Average CO2",       1000, 0, 0, "ppm", true,  ((MainForm)mainParentForm).SS_ShowAveCO2, 4));
-            graphParameters.AddParameter(new Parameter(18, "Minimum CO",          20, 0, 1, "ppm", false, ((MainForm)mainParentForm).SS_ShowMaxCO, 5));
-            graphParameters.AddParameter(new Parameter(19, "Maximum CO",          20, 0, 1, "ppm", false, ((MainForm)mainParentForm).SS_ShowMinCO, 5));
+            graphParameters.AddParameter(new Parameter(18, "Minimum CO",          20, 0, 1, "ppm", false, ((MainForm)mainParentForm).SS_ShowMinCO, 5));
+            graphParameters.AddParameter(new Parameter(19, "Maximum CO",          20, 0, 1, "ppm", false, ((MainForm)mainParentForm).SS_ShowMaxCO, 5));
             graphParameters.AddParameter(new Parameter(20, "Average CO",          20, 0, 1, "ppm", true,  ((MainForm)mainParentForm).SS_ShowAveCO, 5));
             graphParameters[15].LimitMax = ((MainForm)mainParentForm).MaxCO2;
             graphParameters[16].LimitMax = ((MainForm)mainParentForm).MaxCO2;
@@ -325,9 +325,9 @@ namespace Calbevio.F5E_Analysis
 
                 // The configured range is passed as Max then Min, the same column order the fixed
                 // channels use.
-                graphParameters.AddParameter(new Parameter((ushort)(id + 1), "Minimum " + ext1Name + " (Ext1)", vmax, vmin, dp, units, false, ((MainForm)mainParentForm).SS_ShowMaxExt1, 6));
+                graphParameters.AddParameter(new Parameter((ushort)(id + 1), "Minimum " + ext1Name + " (Ext1)", vmax, vmin, dp, units, false, ((MainForm)mainParentForm).SS_ShowMinExt1, 6));
                 graphParameters[(id + 1)].ShortName = "MinExt1";
-                graphParameters.AddParameter(new Parameter((ushort)(id + 2), "Maximum " + ext1Name + " (Ext1)", vmax, vmin, dp, units, false, ((MainForm)mainParentForm).SS_ShowMinExt1, 6));
+                graphParameters.AddParameter(new Parameter((ushort)(id + 2), "Maximum " + ext1Name + " (Ext1)", vmax, vmin, dp, units, false, ((MainForm)mainParentForm).SS_ShowMaxExt1, 6));
                 graphParameters[(id + 2)].ShortName = "MaxExt1";
                 graphParameters.AddParameter(new Parameter((ushort)(id + 3), "Average " + ext1Name + " (Ext1)", vmax, vmin, dp, units, true,  ((MainForm)mainParentForm).SS_ShowAveExt1, 6));
                 graphParameters[(id + 3)].ShortName = "AveExt1";
@@ -358,11 +358,11 @@ namespace Calbevio.F5E_Analysis
                 float vmin = ((MainForm)mainParentForm).Ext2Min;
                 ushort dp = ((MainForm)mainParentForm).Ext2Decimals;
 
-                graphParameters.AddParameter(new Parameter((ushort)(id + 1), "Minimum " + ext2Name + " (Ext2)", vmax, vmin, dp, units, false, ((MainForm)mainParentForm).SS_ShowMaxExt1, 6));
+                graphParameters.AddParameter(new Parameter((ushort)(id + 1), "Minimum " + ext2Name + " (Ext2)", vmax, vmin, dp, units, false, ((MainForm)mainParentForm).SS_ShowMinExt2, 6));
                 graphParameters[(id + 1)].ShortName = "MinExt2";
-                graphParameters.AddParameter(new Parameter((ushort)(id + 2), "Maximum " + ext2Name + " (Ext2)", vmax, vmin, dp, units, false, ((MainForm)mainParentForm).SS_ShowMinExt1, 6));
+                graphParameters.AddParameter(new Parameter((ushort)(id + 2), "Maximum " + ext2Name + " (Ext2)", vmax, vmin, dp, units, false, ((MainForm)mainParentForm).SS_ShowMaxExt2, 6));
                 graphParameters[(id + 2)].ShortName = "MaxExt2";
-                graphParameters.AddParameter(new Parameter((ushort)(id + 3), "Average " + ext2Name + " (Ext2)", vmax, vmin, dp, units, true,  ((MainForm)mainParentForm).SS_ShowAveExt1, 6));
+                graphParameters.AddParameter(new Parameter((ushort)(id + 3), "Average " + ext2Name + " (Ext2)", vmax, vmin, dp, units, true,  ((MainForm)mainParentForm).SS_ShowAveExt2, 6));
                 graphParameters[(id + 3)].ShortName = "AveExt2";
 
                 if (((MainForm)mainParentForm).Ext2ShowUpperLimit)
@@ -389,7 +389,7 @@ namespace Calbevio.F5E_Analysis
 				pointParameters[df].AddParameter(new Parameter(1, "Maximum Air Temp", 100, 0, 0, "°C", false, ((MainForm)mainParentForm).SS_ShowMaxAirTemp, 0));
 				pointParameters[df].AddParameter(new Parameter(2, "Average Air Temp", 100, 0, 0, "°C", true,  ((MainForm)mainParentForm).SS_ShowAveAirTemp, 0));
 				pointParameters[df].AddParameter(new Parameter(3, "Minimum Ambient Temp", 100, 0, 0, "°C", false, ((MainForm)mainParentForm).SS_ShowMinAmbTemp, 0));
-				pointParameters[df].AddParameter(new Parameter(4, "Maximum Ambient Temp", 100, 0, 0, "°C", false, ((MainForm)mainParentForm).SS_ShowMaxAirTemp, 0));
+				pointParameters[df].AddParameter(new Parameter(4, "Maximum Ambient Temp", 100, 0, 0, "°C", false, ((MainForm)mainParentForm).SS_ShowMaxAmbTemp, 0));
 				pointParameters[df].AddParameter(new Parameter(5, "Average Ambient Temp", 100, 0, 0, "°C", true,  ((MainForm)mainParentForm).SS_ShowAveAmbTemp, 0));
 				if (MilligramWaterFile == true)
 				{
@@ -418,8 +418,8 @@ namespace Calbevio.F5E_Analysis
 				pointParameters[df].AddParameter(new Parameter(15, "Minimum CO2", 1000, 0, 0, "ppm", false, ((MainForm)mainParentForm).SS_ShowMinCO2, 4));
 				pointParameters[df].AddParameter(new Parameter(16, "Maximum CO2", 1000, 0, 0, "ppm", false, ((MainForm)mainParentForm).SS_ShowMaxCO2, 4));
 				pointParameters[df].AddParameter(new Parameter(17, "Average CO2", 1000, 0, 0, "ppm", true,  ((MainForm)mainParentForm).SS_ShowAveCO2, 4));
-				pointParameters[df].AddParameter(new Parameter(18, "Minimum CO", 20, 0, 1, "ppm", false, ((MainForm)mainParentForm).SS_ShowMaxCO, 5));
-				pointParameters[df].AddParameter(new Parameter(19, "Maximum CO", 20, 0, 1, "ppm", false, ((MainForm)mainParentForm).SS_ShowMinCO, 5));
+				pointParameters[df].AddParameter(new Parameter(18, "Minimum CO", 20, 0, 1, "ppm", false, ((MainForm)mainParentForm).SS_ShowMinCO, 5));
+				pointParameters[df].AddParameter(new Parameter(19, "Maximum CO", 20, 0, 1, "ppm", false, ((MainForm)mainParentForm).SS_ShowMaxCO, 5));
 				pointParameters[df].AddParameter(new Parameter(20, "Average CO", 20, 0, 1, "ppm", true,  ((MainForm)mainParentForm).SS_ShowAveCO, 5));
 				pointParameters[df][9].LimitMax = ((MainForm)mainParentForm).MaxO2;
 				pointParameters[df][10].LimitMax = ((MainForm)mainParentForm).MaxO2;
@@ -479,10 +479,11 @@ namespace Calbevio.F5E_Analysis
 				}
             }
 
-            // Generic limits
-            graphParameters[6].LimitMax = ((MainForm)mainParentForm).MaxDew;
-            graphParameters[7].LimitMax = ((MainForm)mainParentForm).MaxDew;
-            graphParameters[8].LimitMax = ((MainForm)mainParentForm).MaxDew;
+            // Generic limits; an mg/m3 file keeps its water limit on parameters 6 to 8
+            float waterLimit = fm.MilligramWaterFile ? ((MainForm)mainParentForm).MaxH2O : ((MainForm)mainParentForm).MaxDew;
+            graphParameters[6].LimitMax = waterLimit;
+            graphParameters[7].LimitMax = waterLimit;
+            graphParameters[8].LimitMax = waterLimit;
             graphParameters[9].LimitMax = ((MainForm)mainParentForm).MaxO2;
             graphParameters[10].LimitMax = ((MainForm)mainParentForm).MaxO2;
             graphParameters[11].LimitMax = ((MainForm)mainParentForm).MaxO2;
@@ -579,9 +580,9 @@ namespace Calbevio.F5E_Analysis
 
             for (int df = 0; df < 5; ++df)
             {
-                pointParameters[df][6].LimitMax = ((MainForm)mainParentForm).MaxDew;
-                pointParameters[df][7].LimitMax = ((MainForm)mainParentForm).MaxDew;
-                pointParameters[df][8].LimitMax = ((MainForm)mainParentForm).MaxDew;
+                pointParameters[df][6].LimitMax = waterLimit;
+                pointParameters[df][7].LimitMax = waterLimit;
+                pointParameters[df][8].LimitMax = waterLimit;
                 pointParameters[df][9].LimitMax = ((MainForm)mainParentForm).MaxO2;
                 pointParameters[df][10].LimitMax = ((MainForm)mainParentForm).MaxO2;
                 pointParameters[df][11].LimitMax = ((MainForm)mainParentForm).MaxO2;

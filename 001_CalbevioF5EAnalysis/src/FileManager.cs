@@ -847,11 +847,11 @@ namespace Calbevio.F5E_Analysis
                 {
                     // In milligram files the H2O columns are checked with the H2O codes and H2O
                     // limits, so the result is not tied to ambient.
-                    maxH2OFail  = (short) dsGraph.DataSetScaledInt[27][x];
+                    maxH2OFail  = (short) dsGraph.DataSetScaledInt[6][x];
                     minAmbFail  = (short) dsGraph.DataSetScaledInt[3][x];
-                    m_as += CheckFailureFlag(maxH2OFail, ParameterCodes.Code_MinDew, 0, 0);
+                    m_as += CheckFailureFlag(maxH2OFail, ParameterCodes.Code_MinH2O, 0, 0);
 
-                    maxDewFail1 = (short) dsGraph.DataSetScaledInt[28][x];
+                    maxDewFail1 = (short) dsGraph.DataSetScaledInt[7][x];
                     maxAmbFail  = (short) dsGraph.DataSetScaledInt[4][x];
                     m_as += CheckFailureFlag(maxDewFail1, ParameterCodes.Code_MaxH2O, 0, 0);
 
@@ -922,11 +922,13 @@ namespace Calbevio.F5E_Analysis
 
             switch (parameterCodes)
             {
-                case ParameterCodes.Code_MinCO : if (val > ((MainForm)mainParentForm).MaxCO)
+                // CO, O2, dew point and H2O readings are stored in tenths and their limits are in
+                // whole units, so the limits are scaled by ten here.
+                case ParameterCodes.Code_MinCO : if (val > ((MainForm)mainParentForm).MaxCO*10)
 			    failFlags = (uint)(1 << (((int)parameterCodes-2)-1)); break;
-                case ParameterCodes.Code_MaxCO : if (val > ((MainForm)mainParentForm).MaxCO)
+                case ParameterCodes.Code_MaxCO : if (val > ((MainForm)mainParentForm).MaxCO*10)
 			    failFlags = (uint)(1 << (((int)parameterCodes-2)-1)); break;
-                case ParameterCodes.Code_AveCO : if (val > ((MainForm)mainParentForm).MaxCO)
+                case ParameterCodes.Code_AveCO : if (val > ((MainForm)mainParentForm).MaxCO*10)
 			    failFlags = (uint)(1 << (((int)parameterCodes-2)-1)); break;
 
                 case ParameterCodes.Code_MinCO2 : if (val > ((MainForm)mainParentForm).MaxCO2)
@@ -936,30 +938,31 @@ namespace Calbevio.F5E_Analysis
                 case ParameterCodes.Code_AveCO2 : if (val > ((MainForm)mainParentForm).MaxCO2)
 			    failFlags = (uint)(1 << (((int)parameterCodes-2)-1)); break;
 
-                case ParameterCodes.Code_MinO2 : if (val > ((MainForm)mainParentForm).MaxO2 || val < ((MainForm)mainParentForm).MinO2)
+                case ParameterCodes.Code_MinO2 : if (val > ((MainForm)mainParentForm).MaxO2*10 || val < ((MainForm)mainParentForm).MinO2*10)
 			    failFlags = (uint)(1 << (((int)parameterCodes-2)-1)); break;
-                case ParameterCodes.Code_MaxO2 : if (val > ((MainForm)mainParentForm).MaxO2 || val < ((MainForm)mainParentForm).MinO2)
+                case ParameterCodes.Code_MaxO2 : if (val > ((MainForm)mainParentForm).MaxO2*10 || val < ((MainForm)mainParentForm).MinO2*10)
 			    failFlags = (uint)(1 << (((int)parameterCodes-2)-1)); break;
-                case ParameterCodes.Code_AveO2 : if (val > ((MainForm)mainParentForm).MaxO2 || val < ((MainForm)mainParentForm).MinO2)
+                case ParameterCodes.Code_AveO2 : if (val > ((MainForm)mainParentForm).MaxO2*10 || val < ((MainForm)mainParentForm).MinO2*10)
 			    failFlags = (uint)(1 << (((int)parameterCodes-2)-1)); break;
 
                 // The lower test is on the margin below the comparison value (comparison minus
                 // val), not on val itself. Callers pass 0 for H2O, so the margin is just -val.
-                case ParameterCodes.Code_MinH2O : if (val > ((MainForm)mainParentForm).MaxH2O || (comparison - val) < ((MainForm)mainParentForm).MinH2O)
-			    failFlags = (uint)(1 << (((int)parameterCodes-2)-1)); break;
-                case ParameterCodes.Code_MaxH2O : if (val > ((MainForm)mainParentForm).MaxH2O || (comparison - val) < ((MainForm)mainParentForm).MinH2O)
-			    failFlags = (uint)(1 << (((int)parameterCodes-2)-1)); break;
-                case ParameterCodes.Code_AveH2O : if (val > ((MainForm)mainParentForm).MaxH2O || (comparison - val) < ((MainForm)mainParentForm).MinH2O)
-			    failFlags = (uint)(1 << (((int)parameterCodes-2)-1)); break;
+                // H2O is stored as parameters 6 to 8, so its failure bits sit 21 below its codes.
+                case ParameterCodes.Code_MinH2O : if (val > ((MainForm)mainParentForm).MaxH2O*10 || (comparison*10 - val) < ((MainForm)mainParentForm).MinH2O*10)
+			    failFlags = (uint)(1 << (((int)parameterCodes-2)-21-1)); break;
+                case ParameterCodes.Code_MaxH2O : if (val > ((MainForm)mainParentForm).MaxH2O*10 || (comparison*10 - val) < ((MainForm)mainParentForm).MinH2O*10)
+			    failFlags = (uint)(1 << (((int)parameterCodes-2)-21-1)); break;
+                case ParameterCodes.Code_AveH2O : if (val > ((MainForm)mainParentForm).MaxH2O*10 || (comparison*10 - val) < ((MainForm)mainParentForm).MinH2O*10)
+			    failFlags = (uint)(1 << (((int)parameterCodes-2)-21-1)); break;
 
-                // The lower limit applies to how far the dew point sits below ambient. For
-                // example, with ambient 20 and dew 150 (15.0 after scaling), the margin is -130,
-                // which is compared with MinDew.
-                case ParameterCodes.Code_MinDew : if (val > ((MainForm)mainParentForm).MaxDew || (comparison - val) < ((MainForm)mainParentForm).MinDew)
+                // The lower limit applies to how far the dew point sits below ambient. Ambient is
+                // in whole degrees, so it is scaled by ten too: with ambient 20 and dew 150 (15.0
+                // after scaling), the margin is 50 (5.0), which is compared with MinDew*10.
+                case ParameterCodes.Code_MinDew : if (val > ((MainForm)mainParentForm).MaxDew*10 || (comparison*10 - val) < ((MainForm)mainParentForm).MinDew*10)
 			    failFlags = (uint)(1 << (((int)parameterCodes-2)-1)); break;
-                case ParameterCodes.Code_MaxDew : if (val > ((MainForm)mainParentForm).MaxDew || (comparison - val) < ((MainForm)mainParentForm).MinDew)
+                case ParameterCodes.Code_MaxDew : if (val > ((MainForm)mainParentForm).MaxDew*10 || (comparison*10 - val) < ((MainForm)mainParentForm).MinDew*10)
 			    failFlags = (uint)(1 << (((int)parameterCodes-2)-1)); break;
-                case ParameterCodes.Code_AveDew : if (val > ((MainForm)mainParentForm).MaxDew || (comparison - val) < ((MainForm)mainParentForm).MinDew)
+                case ParameterCodes.Code_AveDew : if (val > ((MainForm)mainParentForm).MaxDew*10 || (comparison*10 - val) < ((MainForm)mainParentForm).MinDew*10)
 			    failFlags = (uint)(1 << (((int)parameterCodes-2)-1)); break;
 
                 // Readings were scaled by the same multiplier on load. Limits are multiplied here

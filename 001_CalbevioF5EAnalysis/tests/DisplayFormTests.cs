@@ -188,9 +188,7 @@ namespace Calbevio.F5E_Analysis.Tests
 		public void SpreadsheetShowsTheChosenColumns()
 		{
 			MainForm main = NewMainForm();
-			main.SS_ShowOnlineParameters = true;
-			main.SS_ShowAveAirTemp = main.SS_ShowAveCO2 = true;
-			main.SS_ShowAveAmbTemp = main.SS_ShowAveDewPoint = main.SS_ShowAveO2 = main.SS_ShowAveBar = main.SS_ShowAveCO = false;
+			ShowOnly(main, "SS_ShowAveAirTemp", "SS_ShowAveCO2");
 			DisplayForm display;
 			Open(main, Write("sheet.csv", 5), out display);
 			DataGridView grid = null;

@@ -109,6 +109,14 @@ namespace Calbevio.F5E_Analysis.Tests
 			return Field<ToolStripMenuItem>(main, name);
 		}
 
+		/// <summary>Chooses the spreadsheet columns of online parameters.</summary>
+		public static void ShowOnly(MainForm main, params string[] flags)
+		{
+			main.SS_ShowOnlineParameters = true;
+			foreach (PropertyInfo show in typeof(MainForm).GetProperties().Where(p => p.Name.StartsWith("SS_Show") && !p.Name.EndsWith("Parameters") && p.Name != "SS_ShowFailuresOnly"))
+				show.SetValue(main, flags.Contains(show.Name));
+		}
+
 		/// <summary>A main window with the BS EN12021 limits and no external sensor limits.</summary>
 		public static MainForm NewMainForm(params string[] args)
 		{
