@@ -11,7 +11,8 @@ namespace Calbevio.F5E_Analysis
 	/// The chart of a display window. Rows of the DataStore are drawn in order against their dates
 	/// and times (FileManager pads missed intervals, so rows are evenly spaced), in one band per
 	/// Frame number that has a Displayed parameter. The n-th displayed parameter of a band is
-	/// drawn in ColorForTrace n, with its enabled limits as dashed lines.
+	/// drawn in ColorForTrace n, with its enabled limits as dashed lines. The toolbar above the
+	/// chart moves and zooms the view, and chooses the displayed parameters.
 	/// </summary>
 	public class Graph : UserControl
 	{
@@ -27,11 +28,205 @@ namespace Calbevio.F5E_Analysis
 		private bool smoothTraces;
 		private int updateCount;
 
+		// The view: the rows at the left and right edges, and each frame's value range where the
+		// user has moved or zoomed it. With X auto-scaled the view spans every row; with Y
+		// auto-scaled each band spans the values it shows.
+		private double viewFirst;
+		private double viewLast;
+		private Dictionary<int, float[]> yRanges = new Dictionary<int, float[]>();
+		private bool autoScaleX = true;
+		private bool autoScaleY;
+
+		private Panel toolbar;
+		private ImageList images;
+		private CustomButton btnAutoScaleX;
+		private CustomButton btnAutoScaleY;
+		private CustomButton btnSelect;
+		private Point dragStart;
+		private Rectangle selection;
+		private Rectangle plotOnScreen;
+		private List<KeyValuePair<int, Rectangle>> bandsOnScreen = new List<KeyValuePair<int, Rectangle>>();
+
 		public Graph()
 		{
 			BackColor = Color.White;
 			DoubleBuffered = true;
 			ResizeRedraw = true;
+
+			// The button art is missing: blank pictures, the normal one at index 0 and its
+			// highlight at 1.
+			images = new ImageList();
+			images.ImageSize = new Size(24, 24);
+			images.Images.Add(Blank(Color.Gainsboro));
+			images.Images.Add(Blank(Color.LightSteelBlue));
+			toolbar = new Panel();
+			toolbar.Dock = DockStyle.Top;
+			toolbar.Height = 28;
+			Controls.Add(toolbar);
+			AddButton("ZoomIn", Properties.Resources.ZoomIn, false, delegate { Zoom(0.5); });
+			AddButton("ZoomOut", Properties.Resources.ZoomOut, false, delegate { Zoom(2); });
+			AddButton("MoveLeft", Properties.Resources.MoveLeft, false, delegate { MoveX(-0.25); });
+			AddButton("MoveRight", Properties.Resources.MoveRight, false, delegate { MoveX(0.25); });
+			AddButton("MoveUp", Properties.Resources.MoveUp, false, delegate { MoveY(0.25F); });
+			AddButton("MoveDown", Properties.Resources.MoveDown, false, delegate { MoveY(-0.25F); });
+			btnSelect = AddButton("Select", Properties.Resources.Select, true, delegate { selection = Rectangle.Empty; Redraw(); });
+			AddButton("ZoomToRectangle", Properties.Resources.ZoomToRectangle, false, delegate { ZoomToSelection(); });
+			btnAutoScaleX = AddButton("AutoScaleX", Properties.Resources.AutoScaleX, true, delegate { SetAutoScaleX(btnAutoScaleX.IsPressed); });
+			btnAutoScaleX.IsPressed = true;
+			btnAutoScaleY = AddButton("AutoScaleY", Properties.Resources.AutoScaleY, true, delegate { SetAutoScaleY(btnAutoScaleY.IsPressed); });
+			AddButton("DateRange", Properties.Resources.DateRange, false, delegate { ShowDataRange(); });
+			AddButton("SelectParameters", "Select Parameters To Display", false, delegate { SelectParameters(); });
+		}
+
+		private static Bitmap Blank(Color colour)
+		{
+			Bitmap blank = new Bitmap(24, 24);
+			using (Graphics g = Graphics.FromImage(blank))
+			{
+				g.Clear(colour);
+				g.DrawRectangle(Pens.Gray, 0, 0, 23, 23);
+			}
+			return blank;
+		}
+
+		private CustomButton AddButton(string name, string toolTip, bool isToggle, EventHandler click)
+		{
+			CustomButton button = new CustomButton(toolTip, isToggle);
+			button.Name = name;
+			button.ImageList = images;
+			button.ImageIndex = 0;
+			button.SetBounds(4 + toolbar.Controls.Count * 28, 2, 24, 24);
+			button.Click += click;
+			toolbar.Controls.Add(button);
+			return button;
+		}
+
+		/// <summary>
+		/// Narrows (factor below 1) or widens the time span shown around its centre.
+		/// </summary>
+		private void Zoom(double factor)
+		{
+			SetAutoScaleX(false);
+			double centre = (viewFirst + viewLast) / 2;
+			double half = Math.Max(1, (viewLast - viewFirst) * factor / 2);
+			viewFirst = centre - half;
+			viewLast = centre + half;
+			Redraw();
+		}
+
+		private void MoveX(double fraction)
+		{
+			SetAutoScaleX(false);
+			double shift = (viewLast - viewFirst) * fraction;
+			viewFirst += shift;
+			viewLast += shift;
+			Redraw();
+		}
+
+		/// <summary>
+		/// Moves every band's value range by a fraction of its span; up shows higher values.
+		/// </summary>
+		private void MoveY(float fraction)
+		{
+			if (parameterSet == null)
+				return;
+			SetAutoScaleY(false);
+			foreach (KeyValuePair<int, List<Parameter>> band in Bands())
+			{
+				float[] range = Range(band.Key, band.Value);
+				float shift = (range[1] - range[0]) * fraction;
+				yRanges[band.Key] = new float[] { range[0] + shift, range[1] + shift };
+			}
+			Redraw();
+		}
+
+		private void SetAutoScaleX(bool on)
+		{
+			autoScaleX = on;
+			btnAutoScaleX.IsPressed = on;
+			Redraw();
+		}
+
+		/// <summary>
+		/// Turning Y auto-scale off anchors each band at the range it had while auto-scaled.
+		/// </summary>
+		private void SetAutoScaleY(bool on)
+		{
+			if (autoScaleY && !on && parameterSet != null && dataStore != null)
+				foreach (KeyValuePair<int, List<Parameter>> band in Bands())
+					yRanges[band.Key] = Range(band.Key, band.Value);
+			autoScaleY = on;
+			btnAutoScaleY.IsPressed = on;
+			Redraw();
+		}
+
+		/// <summary>
+		/// Shows every row, each band on its parameters' own scale.
+		/// </summary>
+		private void ShowDataRange()
+		{
+			SetAutoScaleY(false);
+			yRanges.Clear();
+			viewFirst = 0;
+			viewLast = dataStore == null ? 1 : Math.Max(1, dataStore.GetNumReadings() - 1);
+			Redraw();
+		}
+
+		/// <summary>
+		/// Zooms to the rectangle dragged in Select View Area: its rows, and in each band it
+		/// crosses the values it covers.
+		/// </summary>
+		private void ZoomToSelection()
+		{
+			if (selection.Width < 2 || plotOnScreen.Width == 0)
+				return;
+			double rowsPerPixel = (viewLast - viewFirst) / plotOnScreen.Width;
+			double first = viewFirst + (selection.Left - plotOnScreen.Left) * rowsPerPixel;
+			double last = viewFirst + (selection.Right - plotOnScreen.Left) * rowsPerPixel;
+			SetAutoScaleX(false);
+			SetAutoScaleY(false);
+			SortedList<int, List<Parameter>> bands = Bands();
+			foreach (KeyValuePair<int, Rectangle> band in bandsOnScreen)
+			{
+				Rectangle covered = Rectangle.Intersect(band.Value, selection);
+				if (covered.Height < 2 || !bands.ContainsKey(band.Key))
+					continue;
+				float[] range = Range(band.Key, bands[band.Key]);
+				float perPixel = (range[1] - range[0]) / band.Value.Height;
+				yRanges[band.Key] = new float[] { range[0] + (band.Value.Bottom - covered.Bottom) * perPixel, range[0] + (band.Value.Bottom - covered.Top) * perPixel };
+			}
+			viewFirst = first;
+			viewLast = last;
+			selection = Rectangle.Empty;
+			btnSelect.IsPressed = false;
+			Redraw();
+		}
+
+		private void SelectParameters()
+		{
+			using (SelectParametersForm form = new SelectParametersForm(parameterSet))
+				form.ShowDialog(this);
+			Redraw();
+		}
+
+		protected override void OnMouseDown(MouseEventArgs e)
+		{
+			if (btnSelect.IsPressed)
+			{
+				dragStart = e.Location;
+				selection = Rectangle.Empty;
+			}
+			base.OnMouseDown(e);
+		}
+
+		protected override void OnMouseMove(MouseEventArgs e)
+		{
+			if (btnSelect.IsPressed && e.Button == MouseButtons.Left)
+			{
+				selection = Rectangle.FromLTRB(Math.Min(dragStart.X, e.X), Math.Min(dragStart.Y, e.Y), Math.Max(dragStart.X, e.X), Math.Max(dragStart.Y, e.Y));
+				Invalidate();
+			}
+			base.OnMouseMove(e);
 		}
 
 		/// <summary>
@@ -57,7 +252,15 @@ namespace Calbevio.F5E_Analysis
 
 		protected override void OnPaint(PaintEventArgs e)
 		{
-			DrawChart(e.Graphics, ClientRectangle);
+			Rectangle chart = Rectangle.FromLTRB(0, toolbar.Bottom, ClientSize.Width, ClientSize.Height);
+			bandsOnScreen.Clear();
+			plotOnScreen = DrawChart(e.Graphics, chart, bandsOnScreen);
+			if (!selection.IsEmpty)
+				using (Pen pen = new Pen(Color.Black))
+				{
+					pen.DashStyle = DashStyle.Dash;
+					e.Graphics.DrawRectangle(pen, selection);
+				}
 		}
 
 		/// <summary>
@@ -80,7 +283,7 @@ namespace Calbevio.F5E_Analysis
 				top += Font.GetHeight(g) + 8;
 				float footerTop = area.Height - Font.GetHeight(g);
 				g.DrawString(footer, Font, Brushes.Black, 0, footerTop);
-				DrawChart(g, Rectangle.FromLTRB(0, (int)top, area.Width, (int)footerTop - 8));
+				DrawChart(g, Rectangle.FromLTRB(0, (int)top, area.Width, (int)footerTop - 8), null);
 				e.Graphics.DrawImage(page, area);
 			}
 			e.HasMorePages = false;
@@ -103,19 +306,54 @@ namespace Calbevio.F5E_Analysis
 			return bands;
 		}
 
-		private void DrawChart(Graphics g, Rectangle bounds)
+		/// <summary>
+		/// The band's value range: its data while Y is auto-scaled, else the user's view of it,
+		/// else its first parameter's scale.
+		/// </summary>
+		private float[] Range(int frame, List<Parameter> traces)
+		{
+			float[] range;
+			if (autoScaleY && dataStore.GetNumReadings() > 0)
+			{
+				range = new float[] { float.MaxValue, float.MinValue };
+				uint rows = dataStore.GetNumReadings();
+				for (uint row = (uint)Math.Max(0, Math.Min(rows - 1, Math.Floor(viewFirst))); row <= Math.Min(rows - 1, Math.Max(0, viewLast)); row++)
+					foreach (Parameter p in traces)
+					{
+						range[0] = Math.Min(range[0], dataStore.GetValue(p, row));
+						range[1] = Math.Max(range[1], dataStore.GetValue(p, row));
+					}
+				if (range[1] - range[0] < 0.001F)
+					range = new float[] { range[0] - 1, range[1] + 1 };
+				return range;
+			}
+			if (yRanges.TryGetValue(frame, out range))
+				return range;
+			return new float[] { traces[0].MinScaled, traces[0].MaxScaled };
+		}
+
+		/// <summary>
+		/// Draws the view and returns the plot area; layout, where given, receives each band's
+		/// frame and rectangle.
+		/// </summary>
+		private Rectangle DrawChart(Graphics g, Rectangle bounds, List<KeyValuePair<int, Rectangle>> layout)
 		{
 			g.FillRectangle(Brushes.White, bounds);
 			if (parameterSet == null || dataStore == null || dataStore.GetNumReadings() == 0)
-				return;
+				return Rectangle.Empty;
 			g.SmoothingMode = smoothTraces ? SmoothingMode.AntiAlias : SmoothingMode.None;
 
 			SortedList<int, List<Parameter>> bands = Bands();
 			Rectangle plot = Rectangle.FromLTRB(bounds.Left + AxisWidth, bounds.Top + 4, bounds.Right - 8, bounds.Bottom - TimeHeight);
 			if (bands.Count == 0 || plot.Width < 10 || plot.Height < 10)
-				return;
-			double first = 0;
-			double last = Math.Max(1, dataStore.GetNumReadings() - 1);
+				return Rectangle.Empty;
+			if (autoScaleX)
+			{
+				viewFirst = 0;
+				viewLast = Math.Max(1, dataStore.GetNumReadings() - 1);
+			}
+			double first = viewFirst;
+			double last = viewLast;
 
 			using (Font small = new Font(Font.FontFamily, 7.5F))
 			{
@@ -125,9 +363,13 @@ namespace Calbevio.F5E_Analysis
 				{
 					Rectangle band = new Rectangle(plot.Left, plot.Top + b * bandHeight, plot.Width, bandHeight);
 					List<Parameter> traces = bands.Values[b];
-					DrawBand(g, small, band, traces, traces[0].MinScaled, traces[0].MaxScaled, first, last);
+					float[] range = Range(bands.Keys[b], traces);
+					DrawBand(g, small, band, traces, range[0], range[1], first, last);
+					if (layout != null)
+						layout.Add(new KeyValuePair<int, Rectangle>(bands.Keys[b], band));
 				}
 			}
+			return plot;
 		}
 
 		private void DrawTimeAxis(Graphics g, Font font, Rectangle plot, double first, double last)
@@ -164,8 +406,8 @@ namespace Calbevio.F5E_Analysis
 			g.SetClip(band);
 			uint rows = dataStore.GetNumReadings();
 			uint from = (uint)Math.Max(0, Math.Floor(first));
-			uint to = (uint)Math.Min(rows - 1, Math.Ceiling(last));
-			uint step = (uint)Math.Max(1, (to - from) / (2 * band.Width));
+			uint to = (uint)Math.Max(0, Math.Min(rows - 1, Math.Ceiling(last)));
+			uint step = (uint)Math.Max(1, ((double)to - from) / (2 * band.Width));
 			float span = high - low;
 			for (int n = 0; n < traces.Count; n++)
 			{
@@ -173,7 +415,7 @@ namespace Calbevio.F5E_Analysis
 				using (Pen pen = new Pen(traceColours[n % traceColours.Length]))
 				{
 					List<PointF> points = new List<PointF>();
-					for (uint row = from; row <= to; row += step)
+					for (uint row = from; row <= to && from < rows; row += step)
 					{
 						float x = (float)(band.Left + (row - first) / (last - first) * band.Width);
 						float y = band.Bottom - (dataStore.GetValue(p, row) - low) / span * band.Height;
@@ -181,7 +423,7 @@ namespace Calbevio.F5E_Analysis
 					}
 					if (points.Count > 1)
 						g.DrawLines(pen, points.ToArray());
-					else
+					else if (points.Count == 1)
 						g.DrawEllipse(pen, points[0].X - 2, points[0].Y - 2, 4, 4);
 
 					pen.DashStyle = DashStyle.Dash;
@@ -232,7 +474,7 @@ namespace Calbevio.F5E_Analysis
 		public DataStore DataStore
 		{
 			get { return dataStore; }
-			set { dataStore = value; Redraw(); }
+			set { dataStore = value; ShowDataRange(); }
 		}
 	}
 }
