@@ -16,13 +16,6 @@ namespace Calbevio.F5E_Analysis.Tests
 	/// </summary>
 	public class DisplayFormTests
 	{
-		private static Graph Open(MainForm main, string path, out DisplayForm display)
-		{
-			display = new DisplayForm(main, path);
-			Assert.True(display.OpenFileOk);
-			return GraphOf(display);
-		}
-
 		[Fact]
 		public void CommandLineFilesOpenAndEnableTheWindowMenus()
 		{

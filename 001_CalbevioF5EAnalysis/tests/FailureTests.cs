@@ -23,13 +23,6 @@ namespace Calbevio.F5E_Analysis.Tests
 			return values;
 		}
 
-		private static Graph Open(MainForm main, string path, out DisplayForm display)
-		{
-			display = new DisplayForm(main, path);
-			Assert.True(display.OpenFileOk);
-			return GraphOf(display);
-		}
-
 		[Fact]
 		public void ReadingsAndLimitsAreComparedInTheSameUnits()
 		{

@@ -43,8 +43,8 @@ namespace Calbevio.F5E_Analysis.Tests
 
 		private static Graph OpenGraph(string path)
 		{
-			DisplayForm display = new DisplayForm(NewMainForm(), path);
-			Graph graph = GraphOf(display);
+			DisplayForm display;
+			Graph graph = Open(NewMainForm(), path, out display);
 			graph.Size = new Size(800, 600);
 			return graph;
 		}

@@ -93,6 +93,14 @@ namespace Calbevio.F5E_Analysis.Tests
 			return (T)owner.GetType().GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(owner);
 		}
 
+		/// <summary>Opens a file in a display window, as the main window does, and returns its graph.</summary>
+		public static Graph Open(MainForm main, string path, out DisplayForm display)
+		{
+			display = new DisplayForm(main, path);
+			Assert.True(display.OpenFileOk);
+			return GraphOf(display);
+		}
+
 		public static Graph GraphOf(Control owner)
 		{
 			foreach (Control c in owner.Controls)
