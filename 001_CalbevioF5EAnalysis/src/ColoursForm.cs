@@ -25,25 +25,33 @@ namespace Calbevio.F5E_Analysis
 				Controls.Add(label);
 				Controls.Add(swatches[i]);
 			}
+			MakeDialog(this, "Trace Colours", new Size(204, 236), new Point(12, 200));
+		}
+
+		/// <summary>
+		/// Lays out a fixed dialog with OK and Cancel buttons, OK's top left at buttons.
+		/// </summary>
+		internal static void MakeDialog(Form dialog, string title, Size clientSize, Point buttons)
+		{
 			Button btnOk = new Button();
 			btnOk.Text = "OK";
 			btnOk.DialogResult = DialogResult.OK;
-			btnOk.SetBounds(12, 200, 80, 24);
+			btnOk.SetBounds(buttons.X, buttons.Y, 80, 24);
 			Button btnCancel = new Button();
 			btnCancel.Text = "Cancel";
 			btnCancel.DialogResult = DialogResult.Cancel;
-			btnCancel.SetBounds(110, 200, 80, 24);
-			Controls.Add(btnOk);
-			Controls.Add(btnCancel);
-			AcceptButton = btnOk;
-			CancelButton = btnCancel;
-			ClientSize = new Size(204, 236);
-			FormBorderStyle = FormBorderStyle.FixedDialog;
-			MaximizeBox = false;
-			MinimizeBox = false;
-			ShowInTaskbar = false;
-			StartPosition = FormStartPosition.CenterParent;
-			Text = "Trace Colours";
+			btnCancel.SetBounds(buttons.X + 92, buttons.Y, 80, 24);
+			dialog.Controls.Add(btnOk);
+			dialog.Controls.Add(btnCancel);
+			dialog.AcceptButton = btnOk;
+			dialog.CancelButton = btnCancel;
+			dialog.ClientSize = clientSize;
+			dialog.FormBorderStyle = FormBorderStyle.FixedDialog;
+			dialog.MaximizeBox = false;
+			dialog.MinimizeBox = false;
+			dialog.ShowInTaskbar = false;
+			dialog.StartPosition = FormStartPosition.CenterParent;
+			dialog.Text = title;
 		}
 
 		private void swatch_Click(object sender, EventArgs e)

@@ -58,25 +58,7 @@ namespace Calbevio.F5E_Analysis
 				group.Controls.Add(showLower[s]);
 				Controls.Add(group);
 			}
-			Button btnOk = new Button();
-			btnOk.Text = "OK";
-			btnOk.DialogResult = DialogResult.OK;
-			btnOk.SetBounds(304, 244, 80, 24);
-			Button btnCancel = new Button();
-			btnCancel.Text = "Cancel";
-			btnCancel.DialogResult = DialogResult.Cancel;
-			btnCancel.SetBounds(392, 244, 80, 24);
-			Controls.Add(btnOk);
-			Controls.Add(btnCancel);
-			AcceptButton = btnOk;
-			CancelButton = btnCancel;
-			ClientSize = new Size(492, 280);
-			FormBorderStyle = FormBorderStyle.FixedDialog;
-			MaximizeBox = false;
-			MinimizeBox = false;
-			ShowInTaskbar = false;
-			StartPosition = FormStartPosition.CenterParent;
-			Text = "Config External Sensors";
+			ColoursForm.MakeDialog(this, "Config External Sensors", new Size(492, 280), new Point(300, 244));
 		}
 
 		private static NumericUpDown NewNumber(int decimalPlaces)
