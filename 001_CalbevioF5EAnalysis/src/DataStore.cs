@@ -164,9 +164,9 @@ namespace Calbevio.F5E_Analysis
 				if (p.Spreadsheet) checkMask += 1U << p.ParamIdent; 
 			}
 			
-			// Counts failing rows before wantedRow, giving a row's position among failure rows.
-			for (i = 0; i < wantedRow; i++) if ((dataSetRowFailures[i] & checkMask) > 0U) row++;
-			return row;
+			// Returns the row of the failure at position wantedRow among failure rows.
+			for (i = 0; i < rows; i++) if ((dataSetRowFailures[i] & checkMask) > 0U && row++ == wantedRow) break;
+			return i;
 		}
 		
 

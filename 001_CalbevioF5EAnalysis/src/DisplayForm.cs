@@ -440,8 +440,8 @@ namespace Calbevio.F5E_Analysis
 			// both must keep this order.
 			pointParameters[0].AddParameter(new Parameter(21, "Oil-Imp", 40, 0, 0, "",  false, ((MainForm)mainParentForm).SS_ShowOilImpactor, 0));
 			pointParameters[1].AddParameter(new Parameter(21, "Oil-Tube", 1, 0, 0, "", false, ((MainForm)mainParentForm).SS_ShowOilTube, 0));
-			pointParameters[2].AddParameter(new Parameter(21, "SO2", 1, 0, 0, "", false, ((MainForm)mainParentForm).SS_ShowSO2, 0));
-			pointParameters[3].AddParameter(new Parameter(21, "NOx", 1, 0, 0, "", false, ((MainForm)mainParentForm).SS_ShowNOx, 0));
+			pointParameters[2].AddParameter(new Parameter(21, "SO2", 1, 0, 1, "", false, ((MainForm)mainParentForm).SS_ShowSO2, 0));
+			pointParameters[3].AddParameter(new Parameter(21, "NOx", 1, 0, 1, "", false, ((MainForm)mainParentForm).SS_ShowNOx, 0));
 			pointParameters[4].AddParameter(new Parameter(21, "Poly", 1, 0, 0, "", false, ((MainForm)mainParentForm).SS_ShowPoly, 0));
 
         }
@@ -674,9 +674,9 @@ namespace Calbevio.F5E_Analysis
                         string str = "F6100_";
                         // The name is built from the first and last record times the file manager
                         // found while reading. It can only be formed after ReadFile succeeds.
-                        str += fm.FirstDateTime.ToString("dd-MMM-yyyy_hh-mm-ss");
+                        str += fm.FirstDateTime.ToString("dd-MMM-yyyy_HH-mm-ss");
                         str += "_to_";
-                        str += fm.LastDateTime.ToString("dd-MMM-yyyy_hh-mm-ss");
+                        str += fm.LastDateTime.ToString("dd-MMM-yyyy_HH-mm-ss");
                         str += ".csv";
 
                         // Check if file already exists

@@ -409,9 +409,8 @@ namespace Calbevio.F5E_Analysis
             ushort 		mins;
 
             int         numPadding;
-            // The default of 3 moves Ext2 failure bits down into Ext1's slots. It is cleared to 0
-            // only when Ext1 limits are checked, so both sensors keep separate bits.
-            int         extOffset   = 3;
+            // Without Ext1, Ext2 is stored in Ext1's slots and its failure bits move down by 3.
+            int         extOffset   = ext1Active ? 0 : 3;
 
             // Get the units (hours, mins, seconds)
             string[] line2 = line.Split(',');
@@ -431,39 +430,39 @@ namespace Calbevio.F5E_Analysis
             maxAmb    = short.Parse(line2[7]);
             aveAmb    = short.Parse(line2[8]);
             // Decimal fields are stored as tenths in a short. For example, "12.3" becomes 123. The
-            // float-to-short cast truncates toward zero, so 12.37 gives 123 and -0.05 gives 0.
-            // Values above 3276.7 wrap around.
-            minDew    = (short)(float.Parse(line2[9], culture) * 10.0);
-            maxDew    = (short)(float.Parse(line2[10], culture) * 10.0);
-            aveDew    = (short)(float.Parse(line2[11], culture) * 10.0);
-            minO2     = (short)(float.Parse(line2[12], culture) * 10.0);
-            maxO2     = (short)(float.Parse(line2[13], culture) * 10.0);
-            aveO2     = (short)(float.Parse(line2[14], culture) * 10.0);
-            minBar    = (short)(float.Parse(line2[15], culture) * 10.0);
-            maxBar    = (short)(float.Parse(line2[16], culture) * 10.0);
-            aveBar    = (short)(float.Parse(line2[17], culture) * 10.0);
+            // field is parsed exactly and the cast truncates toward zero, so 12.37 gives 123 and
+            // -0.05 gives 0. Values above 3276.7 do not fit and stop the load.
+            minDew    = (short)(decimal.Parse(line2[9], culture) * 10.0m);
+            maxDew    = (short)(decimal.Parse(line2[10], culture) * 10.0m);
+            aveDew    = (short)(decimal.Parse(line2[11], culture) * 10.0m);
+            minO2     = (short)(decimal.Parse(line2[12], culture) * 10.0m);
+            maxO2     = (short)(decimal.Parse(line2[13], culture) * 10.0m);
+            aveO2     = (short)(decimal.Parse(line2[14], culture) * 10.0m);
+            minBar    = (short)(decimal.Parse(line2[15], culture) * 10.0m);
+            maxBar    = (short)(decimal.Parse(line2[16], culture) * 10.0m);
+            aveBar    = (short)(decimal.Parse(line2[17], culture) * 10.0m);
             minCO2    = short.Parse(line2[18]);
             maxCO2    = short.Parse(line2[19]);
             aveCO2    = short.Parse(line2[20]);
-            minCO     = (short)(float.Parse(line2[21], culture) * 10.0);
-            maxCO     = (short)(float.Parse(line2[22], culture) * 10.0);
-            aveCO     = (short)(float.Parse(line2[23], culture) * 10.0);
+            minCO     = (short)(decimal.Parse(line2[21], culture) * 10.0m);
+            maxCO     = (short)(decimal.Parse(line2[22], culture) * 10.0m);
+            aveCO     = (short)(decimal.Parse(line2[23], culture) * 10.0m);
 
             if (ext1Active)
             {
                 // The per-sensor multiplier sets the fixed-point scale for ext readings. A reading
                 // of 1.25 with multiplier 100 is stored as 125. The same multiplier has to be
                 // applied to the limits in CheckFailureFlag.
-                minExt1 = (short)(float.Parse(line2[29], culture) * ext1Multiplier);
-                maxExt1 = (short)(float.Parse(line2[30], culture) * ext1Multiplier);
-                aveExt1 = (short)(float.Parse(line2[31], culture) * ext1Multiplier);
+                minExt1 = (short)(decimal.Parse(line2[29], culture) * ext1Multiplier);
+                maxExt1 = (short)(decimal.Parse(line2[30], culture) * ext1Multiplier);
+                aveExt1 = (short)(decimal.Parse(line2[31], culture) * ext1Multiplier);
             }
 
             if (ext2Active)
             {
-                minExt2 = (short)(float.Parse(line2[32], culture) * ext2Multiplier);
-                maxExt2 = (short)(float.Parse(line2[33], culture) * ext2Multiplier);
-                aveExt2 = (short)(float.Parse(line2[34], culture) * ext2Multiplier);
+                minExt2 = (short)(decimal.Parse(line2[32], culture) * ext2Multiplier);
+                maxExt2 = (short)(decimal.Parse(line2[33], culture) * ext2Multiplier);
+                aveExt2 = (short)(decimal.Parse(line2[34], culture) * ext2Multiplier);
             }
 
             // Replace water test with milligram bit if required
@@ -471,9 +470,9 @@ namespace Calbevio.F5E_Analysis
             {
                 // In milligram files, columns 9..11 hold water content rather than dew point. Dew
                 // values are zeroed so the same columns are not counted twice.
-                minH2O = (short)(float.Parse(line2[9], culture) * 10.0);
-                maxH2O = (short)(float.Parse(line2[10], culture) * 10.0);
-                aveH2O = (short)(float.Parse(line2[11], culture) * 10.0);
+                minH2O = (short)(decimal.Parse(line2[9], culture) * 10.0m);
+                maxH2O = (short)(decimal.Parse(line2[10], culture) * 10.0m);
+                aveH2O = (short)(decimal.Parse(line2[11], culture) * 10.0m);
 
                 // Change these values to zero since milligram values are in the MinH2O and MaxH2O maps
                 minDew = maxDew = aveDew = 0;
@@ -559,7 +558,6 @@ namespace Calbevio.F5E_Analysis
                         m_as += CheckFailureFlag(minExt1, ParameterCodes.Code_MinExt1, 0, 0);
                         m_as += CheckFailureFlag(maxExt1, ParameterCodes.Code_MaxExt1, 0, 0);
                         m_as += CheckFailureFlag(aveExt1, ParameterCodes.Code_AveExt1, 0, 0);
-                        extOffset = 0;
                     }
                 }
 
@@ -672,7 +670,7 @@ namespace Calbevio.F5E_Analysis
 
                     string pointStr = line2[26];
                     // SO2 and NOx are numeric, stored as tenths. For example, "2.5" becomes 25.
-                    tubeResult = (short)(float.Parse(pointStr, culture) * 10);
+                    tubeResult = (short)(decimal.Parse(pointStr, culture) * 10);
                 }
 
                 if (line2[27] != "")
@@ -681,7 +679,7 @@ namespace Calbevio.F5E_Analysis
                     ds = dsPoints[3];
 
                     string pointStr = line2[27];
-                    tubeResult = (short)(float.Parse(pointStr, culture) * 10);
+                    tubeResult = (short)(decimal.Parse(pointStr, culture) * 10);
                 }
 
                 if (line2[28] != "")
@@ -796,9 +794,9 @@ namespace Calbevio.F5E_Analysis
             short maxH2OFail;
 
             uint        m_as;
-            // The default of 3 moves Ext2 columns down to 21..23 when Ext1 limits are not checked.
-            // It must match the extOffset rule used in ExtractDataFromLine.
-            int ext2Offset = 3;
+            // Without Ext1, Ext2 is stored in columns 21..23. It must match the extOffset rule
+            // used in ExtractDataFromLine.
+            int ext2Offset = ext1Active ? 0 : 3;
 
             // Convert decimal places into multipliers for numeric display
 
@@ -888,8 +886,6 @@ namespace Calbevio.F5E_Analysis
 
                         aveExt1Fail = (short)dsGraph.DataSetScaledInt[23][x];
                         m_as += CheckFailureFlag(aveExt1Fail, ParameterCodes.Code_AveExt1, 0, 0);
-
-                        ext2Offset = 0;
                     }
                 }
 

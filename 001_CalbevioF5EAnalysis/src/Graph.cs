@@ -364,7 +364,7 @@ namespace Calbevio.F5E_Analysis
 					Rectangle band = new Rectangle(plot.Left, plot.Top + b * bandHeight, plot.Width, bandHeight);
 					List<Parameter> traces = bands.Values[b];
 					float[] range = Range(bands.Keys[b], traces);
-					DrawBand(g, small, band, traces, range[0], range[1], first, last);
+					DrawBand(g, small, band, traces, range[0], range[1], first, last, !autoScaleY && !yRanges.ContainsKey(bands.Keys[b]));
 					if (layout != null)
 						layout.Add(new KeyValuePair<int, Rectangle>(bands.Keys[b], band));
 				}
@@ -372,13 +372,16 @@ namespace Calbevio.F5E_Analysis
 			return plot;
 		}
 
+		/// <summary>
+		/// Ticks stand at readings, a whole number of rows apart and about 110 pixels apart.
+		/// </summary>
 		private void DrawTimeAxis(Graphics g, Font font, Rectangle plot, double first, double last)
 		{
-			int ticks = Math.Max(1, plot.Width / 110);
-			for (int t = 0; t <= ticks; t++)
+			double step = Math.Max(1, Math.Ceiling((last - first) * 110 / plot.Width));
+			for (double tick = Math.Max(0, Math.Ceiling(first / step) * step); tick <= Math.Min(last, dataStore.GetNumReadings() - 1); tick += step)
 			{
-				float x = plot.Left + plot.Width * t / (float)ticks;
-				uint row = (uint)Math.Max(0, Math.Round(first + (last - first) * t / ticks));
+				float x = (float)(plot.Left + (tick - first) / (last - first) * plot.Width);
+				uint row = (uint)tick;
 				g.DrawLine(Pens.Gainsboro, x, plot.Top, x, plot.Bottom);
 				string label = dataStore.GetDateStr(row) + "\n" + dataStore.GetTimeStr(row);
 				SizeF size = g.MeasureString(label, font);
@@ -387,7 +390,11 @@ namespace Calbevio.F5E_Analysis
 			}
 		}
 
-		private void DrawBand(Graphics g, Font font, Rectangle band, List<Parameter> traces, float low, float high, double first, double last)
+		/// <summary>
+		/// Draws a band's traces on low to high, or each on its own scale where ownScale is set;
+		/// the axis is labelled with low and high.
+		/// </summary>
+		private void DrawBand(Graphics g, Font font, Rectangle band, List<Parameter> traces, float low, float high, double first, double last, bool ownScale)
 		{
 			if (high <= low)
 				high = low + 1;
@@ -408,17 +415,19 @@ namespace Calbevio.F5E_Analysis
 			uint from = (uint)Math.Max(0, Math.Floor(first));
 			uint to = (uint)Math.Max(0, Math.Min(rows - 1, Math.Ceiling(last)));
 			uint step = (uint)Math.Max(1, ((double)to - from) / (2 * band.Width));
-			float span = high - low;
 			for (int n = 0; n < traces.Count; n++)
 			{
 				Parameter p = traces[n];
+				bool own = ownScale && p.MaxScaled > p.MinScaled;
+				float bottom = own ? p.MinScaled : low;
+				float span = (own ? p.MaxScaled : high) - bottom;
 				using (Pen pen = new Pen(traceColours[n % traceColours.Length]))
 				{
 					List<PointF> points = new List<PointF>();
 					for (uint row = from; row <= to && from < rows; row += step)
 					{
 						float x = (float)(band.Left + (row - first) / (last - first) * band.Width);
-						float y = band.Bottom - (dataStore.GetValue(p, row) - low) / span * band.Height;
+						float y = band.Bottom - (dataStore.GetValue(p, row) - bottom) / span * band.Height;
 						points.Add(new PointF(x, Math.Max(-10000, Math.Min(10000, y))));
 					}
 					if (points.Count > 1)
@@ -429,12 +438,12 @@ namespace Calbevio.F5E_Analysis
 					pen.DashStyle = DashStyle.Dash;
 					if (p.LimitMaxEnabled)
 					{
-						float y = band.Bottom - (p.LimitMax - low) / span * band.Height;
+						float y = band.Bottom - (p.LimitMax - bottom) / span * band.Height;
 						g.DrawLine(pen, band.Left, y, band.Right, y);
 					}
 					if (p.LimitMinEnabled)
 					{
-						float y = band.Bottom - (p.LimitMin - low) / span * band.Height;
+						float y = band.Bottom - (p.LimitMin - bottom) / span * band.Height;
 						g.DrawLine(pen, band.Left, y, band.Right, y);
 					}
 				}

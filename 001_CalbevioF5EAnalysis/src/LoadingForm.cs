@@ -24,12 +24,13 @@ namespace Calbevio.F5E_Analysis
 			btnCancel.Click += delegate { cancelRequested = true; };
 			Controls.Add(progressBar);
 			Controls.Add(btnCancel);
-			ClientSize = new Size(320, 75);
 			ControlBox = false;
 			FormBorderStyle = FormBorderStyle.FixedDialog;
 			ShowInTaskbar = false;
 			StartPosition = FormStartPosition.CenterScreen;
 			Text = "Loading file...";
+			// Last, once the border and title that Mono sizes the window by are set.
+			ClientSize = new Size(320, 75);
 		}
 
 		public int Max

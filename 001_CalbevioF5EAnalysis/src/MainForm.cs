@@ -70,6 +70,7 @@ namespace Calbevio.F5E_Analysis
 				settings.CallUpgrade  = false;
 				settings.Save();
 			}
+			itemSmoothTraces.Checked = settings.SmoothTraces;
 
 			pageSetupDialog.PageSettings.Landscape     = settings.PrintOrientationLandscape;
 			// Each margin has its own try block so that a failure on one does not skip the others.
@@ -182,6 +183,7 @@ namespace Calbevio.F5E_Analysis
 			this.Cursor = Cursors.WaitCursor;
 			DisplayForm	displayForm	= new DisplayForm(this, fileName);
 			if (displayForm.OpenFileOk) {
+				displayForm.SetSmoothTraces(itemSmoothTraces.Checked);
 				openWindows.Add(displayForm);
 				displayForm.MdiParent = this;
 				// The window is set to maximised before Show so it opens maximised. Every later
@@ -387,11 +389,15 @@ namespace Calbevio.F5E_Analysis
 			}
 			// File -> Print Preview
 			else if (sender.Equals(itemFilePrintPreview)) {
+				// The shared document gets the controller each branch needs, since Mono leaves
+				// the last one on it.
+				printDocument.PrintController = new PreviewPrintController();
 				printPreviewDialog.ShowDialog();
 			}
 			// File -> Print
 			else if (sender.Equals(itemFilePrint)) {
 				if (DialogResult.OK == printDialog.ShowDialog()) {
+					printDocument.PrintController = new StandardPrintController();
 					printDocument.Print();
 				}
 			}

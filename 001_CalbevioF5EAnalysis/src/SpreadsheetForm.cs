@@ -382,14 +382,14 @@ namespace Calbevio.F5E_Analysis {
 					this.Refresh() ;
 					dataGridView1.ClearSelection();
 					if (optsForm.showPointParameters) {
-						tempDS = dataStorePoints[0];
+						tempDS = dataStorePoints[optsForm.showOilTube ? 1 : optsForm.showSO2 ? 2 : optsForm.showNOx ? 3 : optsForm.showPoly ? 4 : 0];
 						if (optsForm.showFailuresOnly) {
 							numFailures = tempDS.GetNumFailures();
 						} else {
 							numFailures = tempDS.GetNumReadings();
 						}
-						// When point parameters are shown, availability is checked on the first
-						// point-test store.
+						// When point parameters are shown, availability is checked on the chosen
+						// point test's store, picked in GetPointDataNumber's order.
 						if (numFailures == 0) {
 							isDataAvailable = false;
 							MessageBox.Show("No data available for that point test parameter", "No data", MessageBoxButtons.OK, MessageBoxIcon.Error);
@@ -803,6 +803,8 @@ namespace Calbevio.F5E_Analysis {
 			}
 			this.dataGridView1.SuspendLayout();
 			dataGridView1.ClearSelection();
+			// No cell may be current while its column is removed.
+			dataGridView1.CurrentCell = null;
 			// Both loops together leave the grid with no columns before they are added again.
 			while(dataGridView1.Columns.Count > 1) {
 				dataGridView1.Columns.RemoveAt(1);
@@ -953,6 +955,8 @@ namespace Calbevio.F5E_Analysis {
 					}
 				}
 			} else { // Average stepping
+				// The last group takes the readings there are.
+				stepPoints = Math.Min(stepPoints, dataSource.GetNumReadings() - row);
 				float[] total = new float[dr.Length-1] ;
 				float[] maxim = new float[dr.Length-1] ;
 				float[] minim = new float[dr.Length-1] ;

@@ -117,24 +117,31 @@ namespace Calbevio.F5E_Analysis.Tests
 		public void CancelOnTheProgressWindowStopsTheLoad()
 		{
 			MainForm main = NewMainForm();
-			WhenShown(f => f is LoadingForm, f => f.Controls.OfType<Button>().First().PerformClick());
+			bool wholeButton = false;
+			WhenShown(f => f is LoadingForm, f =>
+			{
+				Button cancel = f.Controls.OfType<Button>().First();
+				wholeButton = cancel.Bottom <= f.ClientSize.Height;
+				cancel.PerformClick();
+			});
 			DisplayForm display = new DisplayForm(main, Write("long.csv", 3000));
 			Assert.False(display.OpenFileOk);
+			Assert.True(wholeButton);
 		}
 
 		[Fact]
 		public void DataCsvIsRenamedToItsDateRange()
 		{
 			MainForm main = NewMainForm();
-			string path = Write("data.csv", 5);
+			string path = Write("data.csv", 28);
 			List<string> texts = new List<string>();
 			AnswerMessageBox(DialogResult.Yes, texts);
 			DisplayForm display = new DisplayForm(main, path);
 			Assert.True(display.OpenFileOk);
 			Assert.Equal("Do you want to rename the imported file?", texts[0]);
 			Assert.False(File.Exists(path));
-			Assert.True(File.Exists(Path.Combine(Path.GetDirectoryName(path), "F6100_02-Mar-2026_08-00-00_to_02-Mar-2026_09-00-00.csv")));
-			Assert.Equal("F6100_02-Mar-2026_08-00-00_to_02-Mar-2026_09-00-00.csv (ReadOnly)", display.Text);
+			Assert.True(File.Exists(Path.Combine(Path.GetDirectoryName(path), "F6100_02-Mar-2026_08-00-00_to_02-Mar-2026_14-45-00.csv")));
+			Assert.Equal("F6100_02-Mar-2026_08-00-00_to_02-Mar-2026_14-45-00.csv (ReadOnly)", display.Text);
 		}
 
 		[Fact]
@@ -175,6 +182,22 @@ namespace Calbevio.F5E_Analysis.Tests
 			Assert.Equal(Color.FromArgb(255, 1, 2, 3), restarted.ColorForTrace2);
 			Assert.Equal("l/min", restarted.Ext1Units);
 			main.Close();
+		}
+
+		[Fact]
+		public void SmoothTracesIsKeptAndTakenByOpenedWindows()
+		{
+			MainForm main = NewMainForm();
+			main.Show();
+			if (!MenuItem(main, "itemSmoothTraces").Checked)
+				MenuItem(main, "itemSmoothTraces").PerformClick();
+			main.Close();
+			MainForm restarted = NewMainForm(Write("smooth.csv", 6).Replace('/', '\\'));
+			restarted.Show();
+			restarted.CheckCommandLine();
+			Assert.True(MenuItem(restarted, "itemSmoothTraces").Checked);
+			Assert.True(GraphOf(restarted.MdiChildren[0]).SmoothTraces);
+			restarted.Close();
 		}
 
 		[Fact]

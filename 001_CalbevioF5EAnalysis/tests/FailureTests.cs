@@ -43,6 +43,31 @@ namespace Calbevio.F5E_Analysis.Tests
 		}
 
 		[Fact]
+		public void DecimalReadingsAreStoredAsWritten()
+		{
+			MainForm main = NewMainForm();
+			DisplayForm display;
+			Graph graph = Open(main, Write("decimals.csv", 4, values: i => Same(21, "5.1")), out display);
+			Assert.Equal(20.9F, graph.DataStore.GetValue(graph.ParameterSet[11], 0));
+			Assert.Equal(5.1F, graph.DataStore.GetValue(graph.ParameterSet[20], 0));
+			Assert.Equal(7U << 18, graph.DataStore.GetFailureFlags(0));
+		}
+
+		[Fact]
+		public void Ext2IsCheckedOnItsOwnColumnsBesideExt1()
+		{
+			MainForm main = NewMainForm();
+			main.Ext2ShowUpperLimit = true;
+			main.Ext2UpperLimit = 23.0F;
+			DisplayForm display;
+			Graph graph = Open(main, Write("ext2.csv", 4, ext: true), out display);
+			Assert.Equal(1U << 25, graph.DataStore.GetFailureFlags(0));
+			display.ApplyLimits();
+			main.Ext2ShowUpperLimit = false;
+			Assert.Equal(1U << 25, graph.DataStore.GetFailureFlags(0));
+		}
+
+		[Fact]
 		public void WaterAboveItsLimitIsShownFailed()
 		{
 			MainForm main = NewMainForm();

@@ -28,10 +28,10 @@ namespace Calbevio.F5E_Analysis.Tests
 			Call(button, "OnClick", EventArgs.Empty);
 		}
 
-		private static List<int> Paint(Graph graph)
+		private static List<int> Paint(Graph graph, Bitmap screen = null)
 		{
-			using (Bitmap screen = new Bitmap(graph.Width, graph.Height))
-			using (Graphics g = Graphics.FromImage(screen))
+			using (Bitmap own = new Bitmap(graph.Width, graph.Height))
+			using (Graphics g = Graphics.FromImage(screen ?? own))
 				Call(graph, "OnPaint", new PaintEventArgs(g, graph.ClientRectangle));
 			return Field<List<KeyValuePair<int, Rectangle>>>(graph, "bandsOnScreen").Select(b => b.Key).ToList();
 		}
@@ -82,6 +82,42 @@ namespace Calbevio.F5E_Analysis.Tests
 			Press(graph, "DateRange");
 			Assert.Equal(new[] { 0.0, 40.0 }, View(graph));
 			Assert.Empty(yRanges);
+		}
+
+		[Fact]
+		public void TimeLabelsStandOnlyAtReadings()
+		{
+			Graph graph = OpenGraph(Write("ticks.csv", 41));
+			Press(graph, "ZoomOut");
+			using (Bitmap screen = new Bitmap(graph.Width, graph.Height))
+			{
+				Paint(graph, screen);
+				Rectangle plot = Field<Rectangle>(graph, "plotOnScreen");
+				int firstReading = plot.Left + plot.Width / 4;
+				Func<int, int, bool> labelled = (left, right) => Enumerable.Range(left, right - left).Any(x => Enumerable.Range(plot.Bottom + 2, 30).Any(y => screen.GetPixel(x, y).R < 128));
+				Assert.False(labelled(0, firstReading - 40));
+				Assert.True(labelled(firstReading - 40, plot.Right));
+			}
+		}
+
+		[Fact]
+		public void EachTraceOfABandIsDrawnOnItsOwnScale()
+		{
+			MainForm main = NewMainForm();
+			main.Ext1Max = 5;
+			main.Ext2Max = 300;
+			main.Ext2Min = 0;
+			DisplayForm display;
+			Graph graph = Open(main, Write("scales.csv", 11, ext: true, values: i => new Dictionary<int, string> { { 34, (150 + 10 * i).ToString() } }), out display);
+			graph.Size = new Size(800, 600);
+			graph.SmoothTraces = false;
+			graph.ColorForTrace2 = Color.Magenta;
+			using (Bitmap screen = new Bitmap(graph.Width, graph.Height))
+			{
+				Paint(graph, screen);
+				Rectangle band = Field<List<KeyValuePair<int, Rectangle>>>(graph, "bandsOnScreen").Single(b => b.Key == 6).Value;
+				Assert.Contains(Enumerable.Range(band.Left + band.Width / 2, band.Width / 2), x => Enumerable.Range(band.Top, band.Height).Any(y => screen.GetPixel(x, y).ToArgb() == Color.Magenta.ToArgb()));
+			}
 		}
 
 		[Fact]

@@ -37,7 +37,7 @@ namespace Calbevio.F5E_Analysis.Tests
 			Assert.Equal(21.1F, store.GetValue(set[0], 2));
 			Assert.Equal(422F, store.GetValue(set[1], 2));
 			Assert.Equal(1U, store.GetNumFailures());
-			Assert.Equal(1U, store.GetFailureRow(2));
+			Assert.Equal(1U, store.GetFailureRow(0));
 			Assert.Equal(0U, store.GetSampleForDate(new DateTime(2026, 3, 2)));
 			Assert.Equal(5U, store.GetSampleForDate(new DateTime(2026, 3, 2, 9, 0, 0)));
 			Assert.Equal("09:00", store.GetTimeStr(4));

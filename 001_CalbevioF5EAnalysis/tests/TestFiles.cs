@@ -58,7 +58,7 @@ namespace Calbevio.F5E_Analysis.Tests
 		/// Calls act on the first visible open form that matches, from a timer that runs inside
 		/// whatever modal loop the program is in.
 		/// </summary>
-		public static void WhenShown(Func<Form, bool> match, Action<Form> act)
+		public static Timer WhenShown(Func<Form, bool> match, Action<Form> act)
 		{
 			Timer timer = new Timer();
 			timer.Interval = 50;
@@ -73,12 +73,13 @@ namespace Calbevio.F5E_Analysis.Tests
 				}
 			};
 			timer.Start();
+			return timer;
 		}
 
 		/// <summary>Answers the next count message boxes and records their texts.</summary>
-		public static void AnswerMessageBox(DialogResult answer, List<string> texts, int count = 1)
+		public static Timer AnswerMessageBox(DialogResult answer, List<string> texts, int count = 1)
 		{
-			WhenShown(f => f.GetType().Name == "MessageBoxForm", f =>
+			return WhenShown(f => f.GetType().Name == "MessageBoxForm", f =>
 			{
 				FieldInfo text = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance);
 				texts.Add(text == null ? f.Text : (string)text.GetValue(f));
@@ -117,10 +118,11 @@ namespace Calbevio.F5E_Analysis.Tests
 			return Field<ToolStripMenuItem>(main, name);
 		}
 
-		/// <summary>Chooses the spreadsheet columns of online parameters.</summary>
+		/// <summary>Chooses the spreadsheet columns of online parameters, every reading unaggregated.</summary>
 		public static void ShowOnly(MainForm main, params string[] flags)
 		{
 			main.SS_ShowOnlineParameters = true;
+			main.SS_ShowPointParameters = main.SS_ShowFailuresOnly = main.SS_Aggregate = false;
 			foreach (PropertyInfo show in typeof(MainForm).GetProperties().Where(p => p.Name.StartsWith("SS_Show") && !p.Name.EndsWith("Parameters") && p.Name != "SS_ShowFailuresOnly"))
 				show.SetValue(main, flags.Contains(show.Name));
 		}
