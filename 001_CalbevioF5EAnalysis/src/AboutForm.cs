@@ -133,8 +133,8 @@ namespace Calbevio.F5E_Analysis
             {
                 splashProgressBar.Visible = true;
                 // The timer fires every showPeriod/50 ms and each tick adds showPeriod/50 to the
-                // bar, so the bar fills in about 50 ticks; for example, 5000 gives 100 ms ticks,
-                // each adding 100.
+                // bar, up to its maximum, so the bar fills in about 50 ticks; for example, 5000
+                // gives 100 ms ticks, each adding 100.
                 splashTimer.Interval = showPeriod / 50;
                 splashProgressBar.Maximum = showPeriod;
                 splashTimer.Enabled = true;
@@ -143,7 +143,7 @@ namespace Calbevio.F5E_Analysis
 
         private void splashTimer_Tick(object sender, EventArgs e)
         {
-            splashProgressBar.Value = splashProgressBar.Value + (showPeriod / 50);
+            splashProgressBar.Value = Math.Min(splashProgressBar.Maximum, splashProgressBar.Value + (showPeriod / 50));
 
             if (splashProgressBar.Value == splashProgressBar.Maximum)
             {

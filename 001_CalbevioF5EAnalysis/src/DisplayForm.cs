@@ -620,109 +620,120 @@ namespace Calbevio.F5E_Analysis
             // Initial setup
             LoadingForm ldr = new LoadingForm();
             ldr.Show();
-
-			bool ext1, ext2;
-            
-            string ext_1_name;
-            string ext_2_name;
-
-            // Reports which external sensors the file header declares and their names. An empty
-            // name means that sensor is absent, and CreateParamSets relies on this.
-            ReturnVal = fm.CheckFileHeaderForExternalSensors(filePath + "\\" + fileName, out ext1, out ext2, out ext_1_name, out ext_2_name);
-
-            if (ReturnVal == true)
+            try
             {
-                // The header check only gates the read. The result is reset here so that true is
-                // returned only when the data itself was read.
-                ReturnVal = false;
+				bool ext1, ext2;
+            
+                string ext_1_name;
+                string ext_2_name;
 
-                // create parameter sets
-                CreateParamSets(ext_1_name, ext_2_name, fm.MilligramWaterFile);
+                // Reports which external sensors the file header declares and their names. An empty
+                // name means that sensor is absent, and CreateParamSets relies on this.
+                ReturnVal = fm.CheckFileHeaderForExternalSensors(filePath + "\\" + fileName, out ext1, out ext2, out ext_1_name, out ext_2_name);
 
-                // init data storage
-                dataStoreGraph = new DataStore(graphParameters, 1);        // graph
-                // There is one point store per point parameter set, matched index for index.
-                dataStorePoints = new DataStore[5];
-
-                for (int df = 0; df < 5; ++df)
+                if (ReturnVal == true)
                 {
-                    dataStorePoints[df] = new DataStore(pointParameters[df], 1);    // individual points
-                }
+                    // The header check only gates the read. The result is reset here so that true is
+                    // returned only when the data itself was read.
+                    ReturnVal = false;
 
-                // initialize file manager obj     
-				fm.ParameterSetGraph = graphParameters;
-                fm.ParameterSetPoints = pointParameters;
-                fm.DataStoreGraph = dataStoreGraph;
-                fm.DataStorePoints = dataStorePoints;
-                fm.Graph = dataGraph;
-                fm.Loading = ldr;
+                    // create parameter sets
+                    CreateParamSets(ext_1_name, ext_2_name, fm.MilligramWaterFile);
 
-                // read file data
-                if (fm.ReadFile(filePath + "\\" + fileName, ext1, ext2) == true)
-                {
-                    this.statusBarPanel1.Text = "opened";
-                    ReturnVal = true;
+                    // init data storage
+                    dataStoreGraph = new DataStore(graphParameters, 1);        // graph
+                    // There is one point store per point parameter set, matched index for index.
+                    dataStorePoints = new DataStore[5];
 
-                    // attach the data to the graph
-                    dataGraph.ParameterSet = graphParameters;
-                    dataGraph.DataStore = dataStoreGraph;
-
-                    if (renameFile)
+                    for (int df = 0; df < 5; ++df)
                     {
-                        // Rename the imported file (consistent with the file recorder PC program file name)
+                        dataStorePoints[df] = new DataStore(pointParameters[df], 1);    // individual points
+                    }
 
-                        string str = "F6100_";
-                        // The name is built from the first and last record times the file manager
-                        // found while reading. It can only be formed after ReadFile succeeds.
-                        str += fm.FirstDateTime.ToString("dd-MMM-yyyy_HH-mm-ss");
-                        str += "_to_";
-                        str += fm.LastDateTime.ToString("dd-MMM-yyyy_HH-mm-ss");
-                        str += ".csv";
+                    // initialize file manager obj     
+					fm.ParameterSetGraph = graphParameters;
+                    fm.ParameterSetPoints = pointParameters;
+                    fm.DataStoreGraph = dataStoreGraph;
+                    fm.DataStorePoints = dataStorePoints;
+                    fm.Graph = dataGraph;
+                    fm.Loading = ldr;
 
-                        // Check if file already exists
-                        if (File.Exists(filePath + "\\" + str))
+                    // read file data
+                    if (fm.ReadFile(filePath + "\\" + fileName, ext1, ext2) == true)
+                    {
+                        this.statusBarPanel1.Text = "opened";
+                        ReturnVal = true;
+
+                        // attach the data to the graph
+                        dataGraph.ParameterSet = graphParameters;
+                        dataGraph.DataStore = dataStoreGraph;
+
+                        if (renameFile)
                         {
-                            DialogResult res = MessageBox.Show("A file with the name (" + str + ") already exists.\r\n" +
-                                "Would you like to replace it?", "Confirm replace file?",
-                                MessageBoxButtons.OKCancel, MessageBoxIcon.Question);
+                            // Rename the imported file (consistent with the file recorder PC program file name)
 
-                            if (res == DialogResult.OK)
-                            {
-                                File.Delete(filePath + "\\" + str);  // destination path of the file includes the file name
+                            string str = "F6100_";
+                            // The name is built from the first and last record times the file manager
+                            // found while reading. It can only be formed after ReadFile succeeds.
+                            str += fm.FirstDateTime.ToString("dd-MMM-yyyy_HH-mm-ss");
+                            str += "_to_";
+                            str += fm.LastDateTime.ToString("dd-MMM-yyyy_HH-mm-ss");
+                            str += ".csv";
 
-                            }
-                            else
-                            {
-                                // Declining the replace skips both the copy and the delete, so the
-                                // imported file keeps its name.
-                                copiedFile = true;     // just do not do the file replacement operation
-                            }
-                        }
-
-                        if (copiedFile == false)
-                        {
-                            // Copy the original file to a new name and location ready for deletion of the old
-                            // Use the date range of the file to create a unique file name
-
-                            File.Copy(filePath + "\\" + fileName, filePath + "\\" + str);  // destination path of the file includes the file name
-
-                            // The original is deleted only once the copy exists, so a failed copy
-                            // leaves the imported file in place under its old name.
+                            // Check if file already exists
                             if (File.Exists(filePath + "\\" + str))
                             {
-                                File.Delete(filePath + "\\" + fileName);  // destination path of the file includes the file name
-                                this.Text = str + " (ReadOnly)";
+                                DialogResult res = MessageBox.Show("A file with the name (" + str + ") already exists.\r\n" +
+                                    "Would you like to replace it?", "Confirm replace file?",
+                                    MessageBoxButtons.OKCancel, MessageBoxIcon.Question);
+
+                                if (res == DialogResult.OK)
+                                {
+                                    File.Delete(filePath + "\\" + str);  // destination path of the file includes the file name
+
+                                }
+                                else
+                                {
+                                    // Declining the replace skips both the copy and the delete, so the
+                                    // imported file keeps its name.
+                                    copiedFile = true;     // just do not do the file replacement operation
+                                }
                             }
-                            else
+
+                            if (copiedFile == false)
                             {
-                                MessageBox.Show("Could not rename file", "Error");
+                                // Copy the original file to a new name and location ready for deletion of the old
+                                // Use the date range of the file to create a unique file name
+
+                                File.Copy(filePath + "\\" + fileName, filePath + "\\" + str);  // destination path of the file includes the file name
+
+                                // The original is deleted only once the copy exists, so a failed copy
+                                // leaves the imported file in place under its old name.
+                                if (File.Exists(filePath + "\\" + str))
+                                {
+                                    File.Delete(filePath + "\\" + fileName);  // destination path of the file includes the file name
+                                    fileName = str;
+                                    this.Text = str + " (ReadOnly)";
+                                }
+                                else
+                                {
+                                    MessageBox.Show("Could not rename file", "Error");
+                                }
                             }
                         }
                     }
                 }
             }
-
-            ldr.Close();
+            catch (Exception ex)
+            {
+                // A copy or delete that fails during the rename leaves the data read and shown
+                // under the name it was opened with.
+                MessageBox.Show(ex.Message, "Error");
+            }
+            finally
+            {
+                ldr.Close();
+            }
 
             return ReturnVal;
         }

@@ -120,8 +120,8 @@ namespace Calbevio.F5E_Analysis
                         milligramWaterFile = headerLeft == "Date,Time,NumAve,MinAir°C,MaxAir°C,AveAir°C,MinAmb°C,MaxAmb°C,AveAmb°C,MinH2O,MaxH2O,AveH2O,MinO2,MaxO2,AveO2,MinBar,MaxBar,AveBar,MinCO2,MaxCO2,AveCO2,MinCO,MaxCO,AveCO,Oil-Impactor,Oil-Tube,SO2,NOx,Poly";
 
                         // Position 204 holds the comma that follows "Poly", so the external sensor
-                        // names begin at 205.
-                        string headerRight = headerLine.Substring(205, headerLine.Length - 205);
+                        // names begin at 205. A header that ends at "Poly" has none.
+                        string headerRight = headerLine.Substring(Math.Min(205, headerLine.Length));
                         string[] names = headerRight.Split(',');
 
                         // Each external sensor takes three columns (min, max, ave). The first name
@@ -941,14 +941,13 @@ namespace Calbevio.F5E_Analysis
                 case ParameterCodes.Code_AveO2 : if (val > ((MainForm)mainParentForm).MaxO2*10 || val < ((MainForm)mainParentForm).MinO2*10)
 			    failFlags = (uint)(1 << (((int)parameterCodes-2)-1)); break;
 
-                // The lower test is on the margin below the comparison value (comparison minus
-                // val), not on val itself. Callers pass 0 for H2O, so the margin is just -val.
+                // The lower test is on the water content itself; callers pass 0 as comparison.
                 // H2O is stored as parameters 6 to 8, so its failure bits sit 21 below its codes.
-                case ParameterCodes.Code_MinH2O : if (val > ((MainForm)mainParentForm).MaxH2O*10 || (comparison*10 - val) < ((MainForm)mainParentForm).MinH2O*10)
+                case ParameterCodes.Code_MinH2O : if (val > ((MainForm)mainParentForm).MaxH2O*10 || val < ((MainForm)mainParentForm).MinH2O*10)
 			    failFlags = (uint)(1 << (((int)parameterCodes-2)-21-1)); break;
-                case ParameterCodes.Code_MaxH2O : if (val > ((MainForm)mainParentForm).MaxH2O*10 || (comparison*10 - val) < ((MainForm)mainParentForm).MinH2O*10)
+                case ParameterCodes.Code_MaxH2O : if (val > ((MainForm)mainParentForm).MaxH2O*10 || val < ((MainForm)mainParentForm).MinH2O*10)
 			    failFlags = (uint)(1 << (((int)parameterCodes-2)-21-1)); break;
-                case ParameterCodes.Code_AveH2O : if (val > ((MainForm)mainParentForm).MaxH2O*10 || (comparison*10 - val) < ((MainForm)mainParentForm).MinH2O*10)
+                case ParameterCodes.Code_AveH2O : if (val > ((MainForm)mainParentForm).MaxH2O*10 || val < ((MainForm)mainParentForm).MinH2O*10)
 			    failFlags = (uint)(1 << (((int)parameterCodes-2)-21-1)); break;
 
                 // The lower limit applies to how far the dew point sits below ambient. Ambient is

@@ -212,10 +212,13 @@ namespace Calbevio.F5E_Analysis
 				int	h = menuStrip.Items[0].Image.Height;
 				int oldHeight = menuStrip.Height;
 				Bitmap iconBitmap = new Bitmap(w,h);
-				using(Graphics g = Graphics.FromImage(iconBitmap)) {
-					g.DrawImage(displayForm.Icon.ToBitmap(), 0, 0, w, h);
+				using(Graphics g = Graphics.FromImage(iconBitmap))
+				using(Bitmap icon = displayForm.Icon.ToBitmap()) {
+					g.DrawImage(icon, 0, 0, w, h);
 				}
+				Image oldImage = menuStrip.Items[0].Image;
 				menuStrip.Items[0].Image = iconBitmap;
+				oldImage.Dispose();
 				menuStrip.Height = oldHeight;
 			}
 		}

@@ -623,6 +623,7 @@ namespace Calbevio.F5E_Analysis {
 						PopulateSpreadsheet() ;
 					}
 				}
+				optsForm.Dispose();
 			} else if (sender.Equals(this.tsbCopy)) {
 				CopyToClipboard();
 			} else if (sender.Equals(this.tsbSave)) {
@@ -955,14 +956,20 @@ namespace Calbevio.F5E_Analysis {
 					}
 				}
 			} else { // Average stepping
-				// The last group takes the readings there are.
-				stepPoints = Math.Min(stepPoints, dataSource.GetNumReadings() - row);
+				// The last group takes the readings there are. In failures-only mode, row and the
+				// group are positions in the failure list, each mapped to its reading.
+				bool failuresOnly = ((MainForm)mainParentForm).SS_ShowFailuresOnly;
+				stepPoints = Math.Min(stepPoints, (failuresOnly ? dataSource.GetNumFailures() : dataSource.GetNumReadings()) - row);
+				uint lastOrig = failuresOnly ? dataSource.GetFailureRow(row+stepPoints-1) : row+stepPoints-1;
+				if (failuresOnly) {
+					rowOrig = dataSource.GetFailureRow(row);
+				}
 				float[] total = new float[dr.Length-1] ;
 				float[] maxim = new float[dr.Length-1] ;
 				float[] minim = new float[dr.Length-1] ;
 
-				startDateStr = dataSource.GetDateStr(row);
-				startTimeStr = dataSource.GetTimeStr(row);
+				startDateStr = dataSource.GetDateStr(rowOrig);
+				startTimeStr = dataSource.GetTimeStr(rowOrig);
 
 				for (int i=0; i<dr.Length-1; i++) {
 					total[i] = 0;
@@ -973,12 +980,13 @@ namespace Calbevio.F5E_Analysis {
 				}
 				for (uint i = row; i < row+stepPoints; i++) {
 					counter = 0;
+					uint source = failuresOnly ? dataSource.GetFailureRow(i) : i;
 					// The group's failure flags are ORed together. A parameter is marked failed if
 					// any reading in the group failed.
-					fail |= dataSource.GetFailureFlags(i);
+					fail |= dataSource.GetFailureFlags(source);
 					for (int j=0; j<dataParamSet.NumberOfParameters; j++) {
 						if (dataParamSet[j].Spreadsheet) {
-							temp = data[counter][i];
+							temp = data[counter][source];
 							total[counter] += temp;
 							maxim[counter] = Math.Max(maxim[counter], temp);
 							minim[counter] = Math.Min(minim[counter], temp);
@@ -986,8 +994,8 @@ namespace Calbevio.F5E_Analysis {
 						}
 					}
 				}
-				endDateStr = dataSource.GetDateStr(row+stepPoints-1);
-				endTimeStr = dataSource.GetTimeStr(row+stepPoints-1);
+				endDateStr = dataSource.GetDateStr(lastOrig);
+				endTimeStr = dataSource.GetTimeStr(lastOrig);
 				dr[0] = fail;
 				dr[1] = row ;
 				// An aggregated row shows its first and last reading as date and time ranges.

@@ -487,9 +487,10 @@ namespace Calbevio.F5E_Analysis
             {
                 rbAggregate.Checked = value;
                 // Clearing rbAggregate alone would leave neither mode button checked, so
-                // rbIndividual is checked to keep one selected. gbAggregate's enabled state is not
-                // changed here.
+                // rbIndividual is checked to keep one selected. gbAggregate follows the mode, as
+                // it does on a click.
                 if (!value) rbIndividual.Checked = true;
+                gbAggregate.Enabled = value;
             }
         }
 

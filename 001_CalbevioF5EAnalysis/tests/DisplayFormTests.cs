@@ -45,6 +45,11 @@ namespace Calbevio.F5E_Analysis.Tests
 			Assert.Equal("°C", dew.ParameterSet[8].Units);
 			Assert.Equal(-45.0F, dew.DataStore.GetValue(dew.ParameterSet[8], 0));
 			Assert.Equal(-10.0F, dew.ParameterSet[8].LimitMax);
+			string plain = Write("plain.csv", 4);
+			File.WriteAllText(plain, File.ReadAllText(plain).Replace(Header + ",\n", Header + "\n"));
+			Timer error = AnswerMessageBox(DialogResult.OK, new List<string>());
+			Assert.Equal(21, Open(main, plain, out display).ParameterSet.NumberOfParameters);
+			error.Stop();
 
 			Graph water = Open(main, Write("water.csv", 4, milligram: true, values: i => new Dictionary<int, string> { { 11, "12.5" } }), out display);
 			Assert.Equal("mg/m3", water.ParameterSet[8].Units);
@@ -142,6 +147,7 @@ namespace Calbevio.F5E_Analysis.Tests
 			Assert.False(File.Exists(path));
 			Assert.True(File.Exists(Path.Combine(Path.GetDirectoryName(path), "F6100_02-Mar-2026_08-00-00_to_02-Mar-2026_14-45-00.csv")));
 			Assert.Equal("F6100_02-Mar-2026_08-00-00_to_02-Mar-2026_14-45-00.csv (ReadOnly)", display.Text);
+			Assert.Equal("F6100_02-Mar-2026_08-00-00_to_02-Mar-2026_14-45-00.csv", display.FileName);
 		}
 
 		[Fact]

@@ -94,6 +94,7 @@ namespace Calbevio.F5E_Analysis.Tests
 			Graph graph = Open(main, Write("water.csv", 4, milligram: true, values: i => Same(9, i == 2 ? "22.0" : "10.0")), out display);
 			Assert.Equal(0U, graph.DataStore.GetFailureFlags(2));
 			main.MaxH2O = 20.0F;
+			main.MinH2O = 0.0F;
 			display.ApplyLimits();
 			Assert.Equal(0U, graph.DataStore.GetFailureFlags(1));
 			Assert.Equal(7U << 6, graph.DataStore.GetFailureFlags(2));

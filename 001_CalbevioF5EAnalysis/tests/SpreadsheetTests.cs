@@ -76,10 +76,16 @@ namespace Calbevio.F5E_Analysis.Tests
 			ShowOnly(main, "SS_ShowAveCO2");
 			main.SS_ShowFailuresOnly = true;
 			DisplayForm display;
-			Open(main, Write("fails.csv", 8, values: i => new Dictionary<int, string> { { 20, i >= 1 && i <= 6 ? "600" : "420" } }), out display);
+			Open(main, Write("fails.csv", 8, values: i => new Dictionary<int, string> { { 20, i >= 1 && i <= 6 ? (600 + i).ToString() : "420" } }), out display);
 			string[][] cells = Sheet(display);
-			main.SS_ShowFailuresOnly = false;
+			main.SS_Aggregate = true;
+			main.SS_AggregateInterval = 3;
+			main.SS_First = false;
+			main.SS_Average = true;
+			string[][] groups = Sheet(display);
+			main.SS_ShowFailuresOnly = main.SS_Aggregate = false;
 			Assert.Equal(new[] { "08:15", "08:30", "08:45", "09:00", "09:15", "09:30" }, cells.Select(r => r[3]));
+			Assert.Equal(new[] { "08:15 - 08:45|(FAIL)   602", "09:00 - 09:30|(FAIL)   605" }, groups.Select(r => r[3] + "|" + r[4]));
 		}
 
 		[Fact]

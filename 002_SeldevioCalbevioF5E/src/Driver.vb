@@ -247,9 +247,11 @@ Public Class Driver
         ftStatus = Seldevio.FTDI232.FTDI232Driver.DeviceInfo(CUInt(i), s, Seldevio.FTDI232.FTDI232Driver.DEVICE_INFO.DESCRIPTION)
         If (ftStatus = Seldevio.FTDI232.FTDI232Driver.FT_STATUS.FT_OK) AndAlso (s = DEVICE_DESCRIPTION) Then
           ftStatus = Seldevio.FTDI232.FTDI232Driver.DeviceInfo(CUInt(i), s, Seldevio.FTDI232.FTDI232Driver.DEVICE_INFO.SERIAL_NUMBER)
-          If (ftStatus = Seldevio.FTDI232.FTDI232Driver.FT_STATUS.FT_OK) AndAlso Not usbSerialNumbersInUse.Contains(s) Then
-            devList.Add(s)
-          End If
+          SyncLock usbSerialNumbersInUse
+            If (ftStatus = Seldevio.FTDI232.FTDI232Driver.FT_STATUS.FT_OK) AndAlso Not usbSerialNumbersInUse.Contains(s) Then
+              devList.Add(s)
+            End If
+          End SyncLock
         End If
         i = CShort(i + 1)
       End While
@@ -403,7 +405,9 @@ Public Class Driver
       If usbDriver.IsOpen Then
         usbDriver.Close()
       End If
-      usbSerialNumbersInUse.Remove(openSerialNumber)
+      SyncLock usbSerialNumbersInUse
+        usbSerialNumbersInUse.Remove(openSerialNumber)
+      End SyncLock
       openSerialNumber = ""
     End If
   End Sub
@@ -416,7 +420,9 @@ Public Class Driver
     openSerialNumber = CStr(devList(CInt(devNum)))
     ' The serial number is recorded as in use before the port is opened. It stays recorded if
     ' opening fails, until Close removes it.
-    usbSerialNumbersInUse.Add(openSerialNumber)
+    SyncLock usbSerialNumbersInUse
+      usbSerialNumbersInUse.Add(openSerialNumber)
+    End SyncLock
 
     ' open port
     Open = False
@@ -674,6 +680,8 @@ Public Class Driver
               End If
 
             End If
+          Else
+            ok = False
           End If
 
         End If
@@ -719,10 +727,14 @@ Public Class Driver
             End If
 
           End If
+        Else
+          ok = False
         End If
       Else
         Return False
       End If
+    Else
+      ok = False
     End If
 
     Return ok
@@ -1150,6 +1162,8 @@ Public Class Driver
         Readings(i) = readVal
         CalVals(i) = calVal
       Next
+    Else
+      Return False
     End If
     Return True
   End Function
@@ -1965,11 +1979,15 @@ Public Class Driver
         ftBuff(byteCount + 2) = Chk
         startByte += bytesInLine
         ' Input is read away before each block, so the wait below only sees the answer to this
-        ' block. The answer's value is not checked, and the wait has no time limit.
+        ' block. The answer's value is not checked; no answer within a second fails the call.
         usbDriver.ReadBytes(buf)      'clears the in buffer
         usbDriver.WriteBytes(ftBuff, bytesInLine + 3)
-        While usbDriver.NumInBytes < 1  ' wait for something
+        Dim blockTimeout As Date = System.DateTime.Now.AddMilliseconds(1000)
+        While usbDriver.NumInBytes < 1 AndAlso System.DateTime.Now < blockTimeout  ' wait for something
         End While
+        If usbDriver.NumInBytes < 1 Then
+          LCDDoProgram = False
+        End If
       End While
 
     Else

@@ -37,6 +37,8 @@ Public Class DriverTests
     Assert.Equal(0, closed.GetSerial())
     Assert.Equal(0, closed.ReadFWVersion())
     Assert.Null(closed.GetCertificateLogoAsStream())
+    Dim found As Integer, dates(9) As Date, readings(9), cals(9), since(9) As Integer
+    Assert.False(closed.GetCO2CalRecords(found, dates, readings, cals, since))
   End Sub
 
   <Fact>
@@ -250,6 +252,9 @@ Public Class DriverTests
     Assert.True(unit.LCDStartProgram())
     Assert.True(unit.LCDDoProgram(image, image.Length, image.Length))
     Assert.True(unit.LCDEndProgram())
+    If major >= 4 Then
+      Assert.False(unit.LCDDoProgram(image, image.Length, image.Length))
+    End If
     Assert.Equal(127, unit.ReadFWVersion())
   End Sub
 
@@ -265,6 +270,8 @@ Public Class DriverTests
       Assert.True(unit.ProgramBytes(bytes, bytes.Length, 1000))
     Next
     Assert.Equal(expected, unit.CheckFWUpgradeResult(2000))
+    Dim afterLoader As Byte() = Text.Encoding.ASCII.GetBytes(lines(0))
+    Assert.False(unit.ProgramBytes(afterLoader, afterLoader.Length, 200))
     Assert.Equal(127, unit.ReadFWVersion())
   End Sub
 
