@@ -170,28 +170,28 @@ namespace Calbevio.F5E_Analysis
         // Print graph
         public void PrintPage(PrintPageEventArgs e)
         {
-            string str1 = "F6100 Safe-Air Monitor Readings";
-            string str2 = "File: " + Path.GetFileName(fileName);
-            str2 = str2 + " - (printed: " + DateTime.Now.ToString("dd MMM yyyy") + ")";
+            string header1 = "F6100 Safe-Air Monitor Readings";
+            string header2 = "File: " + Path.GetFileName(fileName);
+            header2 = header2 + " - (printed: " + DateTime.Now.ToString("dd MMM yyyy") + ")";
 
             // Standard numbers 1 to 7 add the named standard to the heading. Any other value,
             // including 0, prints "Custom Limits".
             switch (((MainForm)mainParentForm).SelectedStandard)
             {
-                case 1: str1 = str1 + " (BS EN12021)"; break;
-                case 2: str1 = str1 + " (EN12021)"; break;
-                case 3: str1 = str1 + " (CGA G7.1)"; break;
-                case 4: str1 = str1 + " (CSA Z180.1)"; break;
-                case 5: str1 = str1 + " (AS/NZS 1715)"; break;
-                case 6: str1 = str1 + " (AS/NZS 2299.1)"; break;
-                case 7: str1 = str1 + " (HTM 02-01 med & Surg Air)"; break;
-                default: str1 = str1 + " (Custom Limits)"; break;
+                case 1: header1 = header1 + " (BS EN12021)"; break;
+                case 2: header1 = header1 + " (EN12021)"; break;
+                case 3: header1 = header1 + " (CGA G7.1)"; break;
+                case 4: header1 = header1 + " (CSA Z180.1)"; break;
+                case 5: header1 = header1 + " (AS/NZS 1715)"; break;
+                case 6: header1 = header1 + " (AS/NZS 2299.1)"; break;
+                case 7: header1 = header1 + " (HTM 02-01 med & Surg Air)"; break;
+                default: header1 = header1 + " (Custom Limits)"; break;
             }
 
             // Headers and footer are set just before printing, so they reflect the standard
             // selected at print time.
-            dataGraph.Header1 = str1;
-            dataGraph.Header2 = str2;
+            dataGraph.Header1 = header1;
+            dataGraph.Header2 = header2;
             dataGraph.Footer = "www.safeair-monitors.example";
             dataGraph.PrintPage(e);
         }

@@ -401,7 +401,7 @@ namespace Calbevio.F5E_Analysis
             short       minCO, maxCO, aveCO, minExt1 = 0, maxExt1 = 0, aveExt1 = 0, minExt2 = 0, maxExt2 = 0, aveExt2 = 0;
             short       minH2O, maxH2O, aveH2O;
 
-            uint        m_as;
+            uint        failureMask;
 
             short       tubeResult = 0;
 
@@ -413,56 +413,56 @@ namespace Calbevio.F5E_Analysis
             int         extOffset   = ext1Active ? 0 : 3;
 
             // Get the units (hours, mins, seconds)
-            string[] line2 = line.Split(',');
-            ExtractDateAndTime(ref line2, out date, out hours, out mins);
+            string[] strs = line.Split(',');
+            ExtractDateAndTime(ref strs, out date, out hours, out mins);
 
             sampleMins = (ushort)(hours * 60 + mins);
             newDateTime = new DateTime(date.Year, date.Month, date.Day, hours, mins, 0);
 
             // Replace string with numeric data
-            m_as = 0;
+            failureMask = 0;
 
-            ushort    numAvg    = ushort.Parse(line2[2]);
-            minAir    = short.Parse(line2[3]);
-            maxAir    = short.Parse(line2[4]);
-            aveAir    = short.Parse(line2[5]);
-            minAmb    = short.Parse(line2[6]);
-            maxAmb    = short.Parse(line2[7]);
-            aveAmb    = short.Parse(line2[8]);
+            ushort    numAvg    = ushort.Parse(strs[2]);
+            minAir    = short.Parse(strs[3]);
+            maxAir    = short.Parse(strs[4]);
+            aveAir    = short.Parse(strs[5]);
+            minAmb    = short.Parse(strs[6]);
+            maxAmb    = short.Parse(strs[7]);
+            aveAmb    = short.Parse(strs[8]);
             // Decimal fields are stored as tenths in a short. For example, "12.3" becomes 123. The
             // field is parsed exactly and the cast truncates toward zero, so 12.37 gives 123 and
             // -0.05 gives 0. Values above 3276.7 do not fit and stop the load.
-            minDew    = (short)(decimal.Parse(line2[9], culture) * 10.0m);
-            maxDew    = (short)(decimal.Parse(line2[10], culture) * 10.0m);
-            aveDew    = (short)(decimal.Parse(line2[11], culture) * 10.0m);
-            minO2     = (short)(decimal.Parse(line2[12], culture) * 10.0m);
-            maxO2     = (short)(decimal.Parse(line2[13], culture) * 10.0m);
-            aveO2     = (short)(decimal.Parse(line2[14], culture) * 10.0m);
-            minBar    = (short)(decimal.Parse(line2[15], culture) * 10.0m);
-            maxBar    = (short)(decimal.Parse(line2[16], culture) * 10.0m);
-            aveBar    = (short)(decimal.Parse(line2[17], culture) * 10.0m);
-            minCO2    = short.Parse(line2[18]);
-            maxCO2    = short.Parse(line2[19]);
-            aveCO2    = short.Parse(line2[20]);
-            minCO     = (short)(decimal.Parse(line2[21], culture) * 10.0m);
-            maxCO     = (short)(decimal.Parse(line2[22], culture) * 10.0m);
-            aveCO     = (short)(decimal.Parse(line2[23], culture) * 10.0m);
+            minDew    = (short)(decimal.Parse(strs[9], culture) * 10.0m);
+            maxDew    = (short)(decimal.Parse(strs[10], culture) * 10.0m);
+            aveDew    = (short)(decimal.Parse(strs[11], culture) * 10.0m);
+            minO2     = (short)(decimal.Parse(strs[12], culture) * 10.0m);
+            maxO2     = (short)(decimal.Parse(strs[13], culture) * 10.0m);
+            aveO2     = (short)(decimal.Parse(strs[14], culture) * 10.0m);
+            minBar    = (short)(decimal.Parse(strs[15], culture) * 10.0m);
+            maxBar    = (short)(decimal.Parse(strs[16], culture) * 10.0m);
+            aveBar    = (short)(decimal.Parse(strs[17], culture) * 10.0m);
+            minCO2    = short.Parse(strs[18]);
+            maxCO2    = short.Parse(strs[19]);
+            aveCO2    = short.Parse(strs[20]);
+            minCO     = (short)(decimal.Parse(strs[21], culture) * 10.0m);
+            maxCO     = (short)(decimal.Parse(strs[22], culture) * 10.0m);
+            aveCO     = (short)(decimal.Parse(strs[23], culture) * 10.0m);
 
             if (ext1Active)
             {
                 // The per-sensor multiplier sets the fixed-point scale for ext readings. A reading
                 // of 1.25 with multiplier 100 is stored as 125. The same multiplier has to be
                 // applied to the limits in CheckFailureFlag.
-                minExt1 = (short)(decimal.Parse(line2[29], culture) * ext1Multiplier);
-                maxExt1 = (short)(decimal.Parse(line2[30], culture) * ext1Multiplier);
-                aveExt1 = (short)(decimal.Parse(line2[31], culture) * ext1Multiplier);
+                minExt1 = (short)(decimal.Parse(strs[29], culture) * ext1Multiplier);
+                maxExt1 = (short)(decimal.Parse(strs[30], culture) * ext1Multiplier);
+                aveExt1 = (short)(decimal.Parse(strs[31], culture) * ext1Multiplier);
             }
 
             if (ext2Active)
             {
-                minExt2 = (short)(decimal.Parse(line2[32], culture) * ext2Multiplier);
-                maxExt2 = (short)(decimal.Parse(line2[33], culture) * ext2Multiplier);
-                aveExt2 = (short)(decimal.Parse(line2[34], culture) * ext2Multiplier);
+                minExt2 = (short)(decimal.Parse(strs[32], culture) * ext2Multiplier);
+                maxExt2 = (short)(decimal.Parse(strs[33], culture) * ext2Multiplier);
+                aveExt2 = (short)(decimal.Parse(strs[34], culture) * ext2Multiplier);
             }
 
             // Replace water test with milligram bit if required
@@ -470,9 +470,9 @@ namespace Calbevio.F5E_Analysis
             {
                 // In milligram files, columns 9..11 hold water content rather than dew point. Dew
                 // values are zeroed so the same columns are not counted twice.
-                minH2O = (short)(decimal.Parse(line2[9], culture) * 10.0m);
-                maxH2O = (short)(decimal.Parse(line2[10], culture) * 10.0m);
-                aveH2O = (short)(decimal.Parse(line2[11], culture) * 10.0m);
+                minH2O = (short)(decimal.Parse(strs[9], culture) * 10.0m);
+                maxH2O = (short)(decimal.Parse(strs[10], culture) * 10.0m);
+                aveH2O = (short)(decimal.Parse(strs[11], culture) * 10.0m);
 
                 // Change these values to zero since milligram values are in the MinH2O and MaxH2O maps
                 minDew = maxDew = aveDew = 0;
@@ -484,7 +484,7 @@ namespace Calbevio.F5E_Analysis
             }
 
             // Check to see if data exists, it might not - it might be a point test on the tube
-            if (!CheckIfPointTest(ref line2))
+            if (!CheckIfPointTest(ref strs))
             {
                 // If this (old) line isn't empty
                 if (lastDateTime != DateTime.MinValue)
@@ -523,30 +523,30 @@ namespace Calbevio.F5E_Analysis
                 }
 
                 // CHECK SENSOR LIMITS 
-                m_as = 0;
-                m_as += CheckFailureFlag(minCO, ParameterCodes.Code_MinCO, 0, 0);
-                m_as += CheckFailureFlag(maxCO, ParameterCodes.Code_MaxCO, 0, 0);
-                m_as += CheckFailureFlag(aveCO, ParameterCodes.Code_AveCO, 0, 0);
+                failureMask = 0;
+                failureMask += CheckFailureFlag(minCO, ParameterCodes.Code_MinCO, 0, 0);
+                failureMask += CheckFailureFlag(maxCO, ParameterCodes.Code_MaxCO, 0, 0);
+                failureMask += CheckFailureFlag(aveCO, ParameterCodes.Code_AveCO, 0, 0);
 
-                m_as += CheckFailureFlag(minCO2, ParameterCodes.Code_MinCO2, 0, 0);
-                m_as += CheckFailureFlag(maxCO2, ParameterCodes.Code_MaxCO2, 0, 0);
-                m_as += CheckFailureFlag(aveCO2, ParameterCodes.Code_AveCO2, 0, 0);
+                failureMask += CheckFailureFlag(minCO2, ParameterCodes.Code_MinCO2, 0, 0);
+                failureMask += CheckFailureFlag(maxCO2, ParameterCodes.Code_MaxCO2, 0, 0);
+                failureMask += CheckFailureFlag(aveCO2, ParameterCodes.Code_AveCO2, 0, 0);
 
-                m_as += CheckFailureFlag(minO2, ParameterCodes.Code_MinO2, 0, 0);
-                m_as += CheckFailureFlag(maxO2, ParameterCodes.Code_MaxO2, 0, 0);
-                m_as += CheckFailureFlag(aveO2, ParameterCodes.Code_AveO2, 0, 0);
+                failureMask += CheckFailureFlag(minO2, ParameterCodes.Code_MinO2, 0, 0);
+                failureMask += CheckFailureFlag(maxO2, ParameterCodes.Code_MaxO2, 0, 0);
+                failureMask += CheckFailureFlag(aveO2, ParameterCodes.Code_AveO2, 0, 0);
 
                 if (milligramWaterFile)
                 {
-                    m_as += CheckFailureFlag(minH2O, ParameterCodes.Code_MinH2O, 0, 0);
-                    m_as += CheckFailureFlag(maxH2O, ParameterCodes.Code_MaxH2O, 0, 0);
-                    m_as += CheckFailureFlag(aveH2O, ParameterCodes.Code_AveH2O, 0, 0);
+                    failureMask += CheckFailureFlag(minH2O, ParameterCodes.Code_MinH2O, 0, 0);
+                    failureMask += CheckFailureFlag(maxH2O, ParameterCodes.Code_MaxH2O, 0, 0);
+                    failureMask += CheckFailureFlag(aveH2O, ParameterCodes.Code_AveH2O, 0, 0);
                 }
                 else
                 {
-                    m_as += CheckFailureFlag(minDew, ParameterCodes.Code_MinDew, minAmb, 0);
-                    m_as += CheckFailureFlag(maxDew, ParameterCodes.Code_MaxDew, maxAmb, 0);
-                    m_as += CheckFailureFlag(aveDew, ParameterCodes.Code_AveDew, aveAmb, 0);
+                    failureMask += CheckFailureFlag(minDew, ParameterCodes.Code_MinDew, minAmb, 0);
+                    failureMask += CheckFailureFlag(maxDew, ParameterCodes.Code_MaxDew, maxAmb, 0);
+                    failureMask += CheckFailureFlag(aveDew, ParameterCodes.Code_AveDew, aveAmb, 0);
                 }
 
                 // Ext limits are only checked when the user shows at least one of that sensor's
@@ -555,9 +555,9 @@ namespace Calbevio.F5E_Analysis
                 {
                     if (((MainForm)mainParentForm).Ext1ShowUpperLimit || ((MainForm)mainParentForm).Ext1ShowLowerLimit)
                     {
-                        m_as += CheckFailureFlag(minExt1, ParameterCodes.Code_MinExt1, 0, 0);
-                        m_as += CheckFailureFlag(maxExt1, ParameterCodes.Code_MaxExt1, 0, 0);
-                        m_as += CheckFailureFlag(aveExt1, ParameterCodes.Code_AveExt1, 0, 0);
+                        failureMask += CheckFailureFlag(minExt1, ParameterCodes.Code_MinExt1, 0, 0);
+                        failureMask += CheckFailureFlag(maxExt1, ParameterCodes.Code_MaxExt1, 0, 0);
+                        failureMask += CheckFailureFlag(aveExt1, ParameterCodes.Code_AveExt1, 0, 0);
                     }
                 }
 
@@ -565,16 +565,16 @@ namespace Calbevio.F5E_Analysis
                 {
                     if (((MainForm)mainParentForm).Ext2ShowUpperLimit || ((MainForm)mainParentForm).Ext2ShowLowerLimit)
                     {
-                        m_as += CheckFailureFlag(minExt2, ParameterCodes.Code_MinExt2, 0, extOffset);
-                        m_as += CheckFailureFlag(maxExt2, ParameterCodes.Code_MaxExt2, 0, extOffset);
-                        m_as += CheckFailureFlag(aveExt2, ParameterCodes.Code_AveExt2, 0, extOffset);
+                        failureMask += CheckFailureFlag(minExt2, ParameterCodes.Code_MinExt2, 0, extOffset);
+                        failureMask += CheckFailureFlag(maxExt2, ParameterCodes.Code_MaxExt2, 0, extOffset);
+                        failureMask += CheckFailureFlag(aveExt2, ParameterCodes.Code_AveExt2, 0, extOffset);
                     }
                 }
 
                 // STORE THE DATA INTO DATASTORE
                 dsGraph.AddDate(date);
                 dsGraph.AddTime(sampleMins);
-                dsGraph.AddFailures(m_as);
+                dsGraph.AddFailures(failureMask);
 
                 dsGraph.AddValue(paramSetGraph[0], minAir);
                 dsGraph.AddValue(paramSetGraph[1], maxAir);
@@ -643,51 +643,51 @@ namespace Calbevio.F5E_Analysis
 
                 // Later non-empty columns override earlier ones. If a row has several spot tests,
                 // only the last one is stored.
-                if (line2[24] != "")
+                if (strs[24] != "")
                 {
                     parSet = paramSetPoints[0];
                     ds = dsPoints[0];
 
-                    string pointStr = line2[24];
+                    string pointStr = strs[24];
 
                     tubeResult = GetOilValFromString(pointStr);
                 }
 
-                if (line2[25] != "")
+                if (strs[25] != "")
                 {
                     parSet = paramSetPoints[1];
                     ds = dsPoints[1];
 
-                    string pointStr = line2[25];
+                    string pointStr = strs[25];
 
                     tubeResult = GetOilValFromString(pointStr);
                 }
 
-                if (line2[26] != "")
+                if (strs[26] != "")
                 {
                     parSet = paramSetPoints[2];
                     ds = dsPoints[2];
 
-                    string pointStr = line2[26];
+                    string pointStr = strs[26];
                     // SO2 and NOx are numeric, stored as tenths. For example, "2.5" becomes 25.
                     tubeResult = (short)(decimal.Parse(pointStr, culture) * 10);
                 }
 
-                if (line2[27] != "")
+                if (strs[27] != "")
                 {
                     parSet = paramSetPoints[3];
                     ds = dsPoints[3];
 
-                    string pointStr = line2[27];
+                    string pointStr = strs[27];
                     tubeResult = (short)(decimal.Parse(pointStr, culture) * 10);
                 }
 
-                if (line2[28] != "")
+                if (strs[28] != "")
                 {
                     parSet = paramSetPoints[4];
                     ds = dsPoints[4];
 
-                    string pointStr = line2[28];
+                    string pointStr = strs[28];
                     // Only the exact strings "Pass" and "Fail" are accepted. Anything else shows a
                     // message and aborts the load.
                     if (pointStr == "Pass")
@@ -701,36 +701,36 @@ namespace Calbevio.F5E_Analysis
                     }
                 }
 
-                m_as = 0;
-                m_as += CheckFailureFlag(minCO, ParameterCodes.Code_MinCO, 0, 0);
-                m_as += CheckFailureFlag(maxCO, ParameterCodes.Code_MaxCO, 0, 0);
-                m_as += CheckFailureFlag(aveCO, ParameterCodes.Code_AveCO, 0, 0);
+                failureMask = 0;
+                failureMask += CheckFailureFlag(minCO, ParameterCodes.Code_MinCO, 0, 0);
+                failureMask += CheckFailureFlag(maxCO, ParameterCodes.Code_MaxCO, 0, 0);
+                failureMask += CheckFailureFlag(aveCO, ParameterCodes.Code_AveCO, 0, 0);
 
-                m_as += CheckFailureFlag(minCO2, ParameterCodes.Code_MinCO2, 0, 0);
-                m_as += CheckFailureFlag(maxCO2, ParameterCodes.Code_MaxCO2, 0, 0);
-                m_as += CheckFailureFlag(aveCO2, ParameterCodes.Code_AveCO2, 0, 0);
+                failureMask += CheckFailureFlag(minCO2, ParameterCodes.Code_MinCO2, 0, 0);
+                failureMask += CheckFailureFlag(maxCO2, ParameterCodes.Code_MaxCO2, 0, 0);
+                failureMask += CheckFailureFlag(aveCO2, ParameterCodes.Code_AveCO2, 0, 0);
 
-                m_as += CheckFailureFlag(minO2, ParameterCodes.Code_MinO2, 0, 0);
-                m_as += CheckFailureFlag(maxO2, ParameterCodes.Code_MaxO2, 0, 0);
-                m_as += CheckFailureFlag(aveO2, ParameterCodes.Code_AveO2, 0, 0);
+                failureMask += CheckFailureFlag(minO2, ParameterCodes.Code_MinO2, 0, 0);
+                failureMask += CheckFailureFlag(maxO2, ParameterCodes.Code_MaxO2, 0, 0);
+                failureMask += CheckFailureFlag(aveO2, ParameterCodes.Code_AveO2, 0, 0);
 
                 if (milligramWaterFile)
                 {
-                    m_as += CheckFailureFlag(minH2O, ParameterCodes.Code_MinH2O, 0, 0);
-                    m_as += CheckFailureFlag(maxH2O, ParameterCodes.Code_MaxH2O, 0, 0);
-                    m_as += CheckFailureFlag(aveH2O, ParameterCodes.Code_AveH2O, 0, 0);
+                    failureMask += CheckFailureFlag(minH2O, ParameterCodes.Code_MinH2O, 0, 0);
+                    failureMask += CheckFailureFlag(maxH2O, ParameterCodes.Code_MaxH2O, 0, 0);
+                    failureMask += CheckFailureFlag(aveH2O, ParameterCodes.Code_AveH2O, 0, 0);
                 }
                 else
                 {
-                    m_as += CheckFailureFlag(minDew, ParameterCodes.Code_MinDew, minAmb, 0);
-                    m_as += CheckFailureFlag(maxDew, ParameterCodes.Code_MaxDew, maxAmb, 0);
-                    m_as += CheckFailureFlag(aveDew, ParameterCodes.Code_AveDew, aveAmb, 0);
+                    failureMask += CheckFailureFlag(minDew, ParameterCodes.Code_MinDew, minAmb, 0);
+                    failureMask += CheckFailureFlag(maxDew, ParameterCodes.Code_MaxDew, maxAmb, 0);
+                    failureMask += CheckFailureFlag(aveDew, ParameterCodes.Code_AveDew, aveAmb, 0);
                 }
 
                 // STORE THE DATA INTO DATASTORE
                 ds.AddDate(date);
                 ds.AddTime(sampleMins);
-                ds.AddFailures(m_as);
+                ds.AddFailures(failureMask);
 
                 ds.AddValue(parSet[0], minAir);
                 ds.AddValue(parSet[1], maxAir);
@@ -788,12 +788,12 @@ namespace Calbevio.F5E_Analysis
             short minCOFail, maxCOFail, aveCOFail;
             short minCO2Fail, maxCO2Fail, aveCO2Fail;
             short maxO2Fail, minO2Fail, aveO2Fail;
-            short maxDewFail, minAmbFail, maxDewFail1, maxAmbFail, aveDewFail, aveAmbFail;
-            short ext1UpperLimitFail, ext1LowerLimitFail, aveExt1Fail;
-            short ext2UpperLimitFail, ext2LowerLimitFail, aveExt2Fail;
-            short maxH2OFail;
+            short minDewFail, minAmbFail, maxDewFail, maxAmbFail, aveDewFail, aveAmbFail;
+            short minExt1Fail, maxExt1Fail, aveExt1Fail;
+            short minExt2Fail, maxExt2Fail, aveExt2Fail;
+            short minH2OFail;
 
-            uint        m_as;
+            uint        failureMask;
             // Without Ext1, Ext2 is stored in columns 21..23. It must match the extOffset rule
             // used in ExtractDataFromLine.
             int ext2Offset = ext1Active ? 0 : 3;
@@ -811,81 +811,81 @@ namespace Calbevio.F5E_Analysis
             for (x = 0; x < dsGraph.ReadingsPerParam; x++)
             {
                 // Map failures onto any values outside the required limits
-                m_as = 0;
+                failureMask = 0;
 
                 minCOFail   = (short) dsGraph.DataSetScaledInt[18][x];
-                m_as += CheckFailureFlag(minCOFail, ParameterCodes.Code_MinCO, 0, 0);
+                failureMask += CheckFailureFlag(minCOFail, ParameterCodes.Code_MinCO, 0, 0);
 
                 maxCOFail   = (short) dsGraph.DataSetScaledInt[19][x];
-                m_as += CheckFailureFlag(maxCOFail, ParameterCodes.Code_MaxCO, 0, 0);
+                failureMask += CheckFailureFlag(maxCOFail, ParameterCodes.Code_MaxCO, 0, 0);
 
                 aveCOFail   = (short) dsGraph.DataSetScaledInt[20][x];
-                m_as += CheckFailureFlag(aveCOFail, ParameterCodes.Code_AveCO, 0, 0);
+                failureMask += CheckFailureFlag(aveCOFail, ParameterCodes.Code_AveCO, 0, 0);
 
                 minCO2Fail  = (short) dsGraph.DataSetScaledInt[15][x];
-                m_as += CheckFailureFlag(minCO2Fail, ParameterCodes.Code_MinCO2, 0, 0);
+                failureMask += CheckFailureFlag(minCO2Fail, ParameterCodes.Code_MinCO2, 0, 0);
 
                 maxCO2Fail  = (short) dsGraph.DataSetScaledInt[16][x];
-                m_as += CheckFailureFlag(maxCO2Fail, ParameterCodes.Code_MaxCO2, 0, 0);
+                failureMask += CheckFailureFlag(maxCO2Fail, ParameterCodes.Code_MaxCO2, 0, 0);
 
                 aveCO2Fail  = (short) dsGraph.DataSetScaledInt[17][x];
-                m_as += CheckFailureFlag(aveCO2Fail, ParameterCodes.Code_AveCO2, 0, 0);
+                failureMask += CheckFailureFlag(aveCO2Fail, ParameterCodes.Code_AveCO2, 0, 0);
 
                 minO2Fail   = (short) dsGraph.DataSetScaledInt[9][x];
-                m_as += CheckFailureFlag(minO2Fail, ParameterCodes.Code_MinO2, 0, 0);
+                failureMask += CheckFailureFlag(minO2Fail, ParameterCodes.Code_MinO2, 0, 0);
 
                 maxO2Fail   = (short) dsGraph.DataSetScaledInt[10][x];
-                m_as += CheckFailureFlag(maxO2Fail, ParameterCodes.Code_MaxO2, 0, 0);
+                failureMask += CheckFailureFlag(maxO2Fail, ParameterCodes.Code_MaxO2, 0, 0);
 
                 aveO2Fail   = (short) dsGraph.DataSetScaledInt[11][x];
-                m_as += CheckFailureFlag(aveO2Fail, ParameterCodes.Code_AveO2, 0, 0);
+                failureMask += CheckFailureFlag(aveO2Fail, ParameterCodes.Code_AveO2, 0, 0);
 
 
                 if (milligramWaterFile)
                 {
                     // In milligram files the H2O columns are checked with the H2O codes and H2O
                     // limits, so the result is not tied to ambient.
-                    maxH2OFail  = (short) dsGraph.DataSetScaledInt[6][x];
+                    minH2OFail  = (short) dsGraph.DataSetScaledInt[6][x];
                     minAmbFail  = (short) dsGraph.DataSetScaledInt[3][x];
-                    m_as += CheckFailureFlag(maxH2OFail, ParameterCodes.Code_MinH2O, 0, 0);
+                    failureMask += CheckFailureFlag(minH2OFail, ParameterCodes.Code_MinH2O, 0, 0);
 
-                    maxDewFail1 = (short) dsGraph.DataSetScaledInt[7][x];
+                    maxDewFail  = (short) dsGraph.DataSetScaledInt[7][x];
                     maxAmbFail  = (short) dsGraph.DataSetScaledInt[4][x];
-                    m_as += CheckFailureFlag(maxDewFail1, ParameterCodes.Code_MaxH2O, 0, 0);
+                    failureMask += CheckFailureFlag(maxDewFail, ParameterCodes.Code_MaxH2O, 0, 0);
 
                     aveDewFail  = (short) dsGraph.DataSetScaledInt[8][x];
                     aveAmbFail  = (short) dsGraph.DataSetScaledInt[5][x];
-                    m_as += CheckFailureFlag(aveDewFail, ParameterCodes.Code_AveH2O, 0, 0);
+                    failureMask += CheckFailureFlag(aveDewFail, ParameterCodes.Code_AveH2O, 0, 0);
                 }
                 else
                 {
-                    maxDewFail  = (short) dsGraph.DataSetScaledInt[6][x];
+                    minDewFail  = (short) dsGraph.DataSetScaledInt[6][x];
                     minAmbFail  = (short) dsGraph.DataSetScaledInt[3][x];
                     // The dew checks pass the matching ambient column so the margin below ambient
                     // can be tested.
-                    m_as += CheckFailureFlag(maxDewFail, ParameterCodes.Code_MinDew, minAmbFail, 0);
+                    failureMask += CheckFailureFlag(minDewFail, ParameterCodes.Code_MinDew, minAmbFail, 0);
 
-                    maxDewFail1 = (short) dsGraph.DataSetScaledInt[7][x];
+                    maxDewFail  = (short) dsGraph.DataSetScaledInt[7][x];
                     maxAmbFail  = (short) dsGraph.DataSetScaledInt[4][x];
-                    m_as += CheckFailureFlag(maxDewFail1, ParameterCodes.Code_MaxDew, maxAmbFail, 0);
+                    failureMask += CheckFailureFlag(maxDewFail, ParameterCodes.Code_MaxDew, maxAmbFail, 0);
 
                     aveDewFail  = (short) dsGraph.DataSetScaledInt[8][x];
                     aveAmbFail  = (short) dsGraph.DataSetScaledInt[5][x];
-                    m_as += CheckFailureFlag(aveDewFail, ParameterCodes.Code_AveDew, aveAmbFail, 0);
+                    failureMask += CheckFailureFlag(aveDewFail, ParameterCodes.Code_AveDew, aveAmbFail, 0);
                 }
 
                 if (ext1Active)
                 {
                     if (((MainForm)mainParentForm).Ext1ShowUpperLimit || ((MainForm)mainParentForm).Ext1ShowLowerLimit)
                     {
-                        ext1UpperLimitFail = (short)dsGraph.DataSetScaledInt[21][x];
-                        m_as += CheckFailureFlag(ext1UpperLimitFail, ParameterCodes.Code_MinExt1, 0, 0);
+                        minExt1Fail = (short)dsGraph.DataSetScaledInt[21][x];
+                        failureMask += CheckFailureFlag(minExt1Fail, ParameterCodes.Code_MinExt1, 0, 0);
 
-                        ext1LowerLimitFail = (short)dsGraph.DataSetScaledInt[22][x];
-                        m_as += CheckFailureFlag(ext1LowerLimitFail, ParameterCodes.Code_MaxExt1, 0, 0);
+                        maxExt1Fail = (short)dsGraph.DataSetScaledInt[22][x];
+                        failureMask += CheckFailureFlag(maxExt1Fail, ParameterCodes.Code_MaxExt1, 0, 0);
 
                         aveExt1Fail = (short)dsGraph.DataSetScaledInt[23][x];
-                        m_as += CheckFailureFlag(aveExt1Fail, ParameterCodes.Code_AveExt1, 0, 0);
+                        failureMask += CheckFailureFlag(aveExt1Fail, ParameterCodes.Code_AveExt1, 0, 0);
                     }
                 }
 
@@ -895,18 +895,18 @@ namespace Calbevio.F5E_Analysis
                     {
                         // With ext2Offset 3 this reads columns 21..23, where Ext2 is stored when
                         // Ext1 is inactive. With ext2Offset 0 it reads 24..26.
-                        ext2UpperLimitFail = (short)dsGraph.DataSetScaledInt[24 - (ext2Offset)][x];
-                        m_as += CheckFailureFlag(ext2UpperLimitFail, ParameterCodes.Code_MinExt2, 0, ext2Offset);
+                        minExt2Fail = (short)dsGraph.DataSetScaledInt[24 - (ext2Offset)][x];
+                        failureMask += CheckFailureFlag(minExt2Fail, ParameterCodes.Code_MinExt2, 0, ext2Offset);
 
-                        ext2LowerLimitFail = (short)dsGraph.DataSetScaledInt[25 - (ext2Offset)][x];
-                        m_as += CheckFailureFlag(ext2LowerLimitFail, ParameterCodes.Code_MaxExt2, 0, ext2Offset);
+                        maxExt2Fail = (short)dsGraph.DataSetScaledInt[25 - (ext2Offset)][x];
+                        failureMask += CheckFailureFlag(maxExt2Fail, ParameterCodes.Code_MaxExt2, 0, ext2Offset);
 
                         aveExt2Fail = (short)dsGraph.DataSetScaledInt[26 - ext2Offset][x];
-                        m_as += CheckFailureFlag(aveExt2Fail, ParameterCodes.Code_AveExt2, 0, ext2Offset);
+                        failureMask += CheckFailureFlag(aveExt2Fail, ParameterCodes.Code_AveExt2, 0, ext2Offset);
                     }
                 }
 
-                dsGraph.SetFailures(x, m_as);
+                dsGraph.SetFailures(x, failureMask);
             }
 
         }

@@ -642,8 +642,8 @@ namespace Calbevio.F5E_Analysis {
 		}
 
 		private void dataGridView1_CellValueNeeded(object sender, System.Windows.Forms.DataGridViewCellValueEventArgs e) {
-			string intString = "0" ;
-			int grouVal = 0;
+			string formatString = "0" ;
+			int pointDataNumber = 0;
 			int paramVal = 1000 ;
 			int numParams = 0 ;
 			int pIndex = 0;
@@ -676,11 +676,11 @@ namespace Calbevio.F5E_Analysis {
 					failMask = (uint)1<<pIndex;
 					param = graphParams[pIndex];
 				} else {
-					grouVal = GetPointDataNumber();
-					pIndex = ColIndexToParamIndex(e.ColumnIndex-ColOffsetForParameters, pointParams[grouVal]);
+					pointDataNumber = GetPointDataNumber();
+					pIndex = ColIndexToParamIndex(e.ColumnIndex-ColOffsetForParameters, pointParams[pointDataNumber]);
 					failMask = (uint)1<<pIndex;
-					param = pointParams[grouVal][pIndex];
-					numParams = pointParams[grouVal].NumberOfSpreadParameters;
+					param = pointParams[pointDataNumber][pIndex];
+					numParams = pointParams[pointDataNumber].NumberOfSpreadParameters;
 					if ((e.ColumnIndex-ColOffsetForParameters+1) == numParams) {
 						// paramVal is read only for the last spread column, which holds the point
 						// test result. The cast from the float column truncates it to the category
@@ -693,16 +693,16 @@ namespace Calbevio.F5E_Analysis {
 				// tests 2 and 3, and turned into a category text for tests 0, 1 and 4.
 				if (((MainForm)mainParentForm).SS_ShowOnlineParameters ||
 					(e.ColumnIndex-ColOffsetForParameters+1) < numParams ||
-					((e.ColumnIndex-ColOffsetForParameters+1) == numParams && (grouVal==2||grouVal==3))) {
+					((e.ColumnIndex-ColOffsetForParameters+1) == numParams && (pointDataNumber==2||pointDataNumber==3))) {
 					int decPlaces = param.DecimalPlaces;
 					// DecimalPlaces indexes the power table, so only 0 to 4 decimal places are
 					// valid. Any other value throws IndexOutOfRangeException.
 					int power = this.power[decPlaces];
 
 					if (decPlaces > 0) {
-						intString += '.';
+						formatString += '.';
 						for (int i=0; i<decPlaces; i++) {
-							intString += '0';
+							formatString += '0';
 						}
 					}
 					if (((uint)myDataRow[0] & failMask) != 0) {
@@ -711,9 +711,9 @@ namespace Calbevio.F5E_Analysis {
 					// The stored value is a scaled integer. For example, 1234 with DecimalPlaces 2
 					// is divided by 100 and formatted with "0.00", giving "12.34". With its fail
 					// bit set it shows "(FAIL)   12.34".
-					e.Value = failString+((float)myDataRow[e.ColumnIndex]/power).ToString(intString);
+					e.Value = failString+((float)myDataRow[e.ColumnIndex]/power).ToString(formatString);
 				} else {
-					switch (grouVal) {
+					switch (pointDataNumber) {
 						case 0 :
 							switch (paramVal) {
 								case 0 :
@@ -852,14 +852,14 @@ namespace Calbevio.F5E_Analysis {
 		/// 0 when none is, so the lowest index wins if several are set.
 		/// </summary>
 		private int GetPointDataNumber() {
-			int grouVal = 0;
+			int pointDataNumber = 0;
 			for (int i=0; i<5; i++) {
 				if (pointParams[i][21].Spreadsheet) {
-					grouVal = i;
+					pointDataNumber = i;
 					break;
 				}
 			}
-			return grouVal;
+			return pointDataNumber;
 		}
 
 		public void PopulateSpreadsheet() {
@@ -867,7 +867,7 @@ namespace Calbevio.F5E_Analysis {
 			uint numOfRows ;
 			uint steppingRows = 1;
 			uint counter;
-			int counter2 = 0;
+			int rowsAdded = 0;
 			int numCols;
 			ParameterSet dataParamSet;
 			DataStore dataSource;
@@ -903,10 +903,10 @@ namespace Calbevio.F5E_Analysis {
 				GetData(ref myRow, counter, steppingRows);
 				dataTable.Rows.Add(myRow);
 				counter += steppingRows;
-				counter2++;
+				rowsAdded++;
 			}
 			dataTable.AcceptChanges();
-			dataGridView1.RowCount = counter2+1; // ask for one extra row for new row
+			dataGridView1.RowCount = rowsAdded+1; // ask for one extra row for new row
 			dataGridView1.ColumnCount = numCols;
 			dataGridView1.Visible = true ;
 			this.Cursor = Cursors.Default ;
