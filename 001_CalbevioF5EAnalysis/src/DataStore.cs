@@ -59,7 +59,7 @@ namespace Calbevio.F5E_Analysis
 					indexWanted++;
 				}
 			}
-			return (uint)indexWanted;
+			return indexWanted;
     }
 		
 		public DateTime GetDate(uint RowIndex)
@@ -97,7 +97,7 @@ namespace Calbevio.F5E_Analysis
       String strTime = "";
       if (RowIndex < rows)
       {
-        itime = (int)dataSetRowTime[RowIndex];
+        itime = dataSetRowTime[RowIndex];
         hh = itime / 60;
         itime %= 60;
       }
@@ -124,7 +124,7 @@ namespace Calbevio.F5E_Analysis
     {
       // ParamIdent indexes both the scaled arrays and the failure bit masks, so it must be below
       // NumberOfParameters.
-      if (((int)Param.ParamIdent) >= ps.NumberOfParameters)
+      if (Param.ParamIdent >= ps.NumberOfParameters)
       {
         throw new ArgumentException("Parameter Invalid");
       }
@@ -226,10 +226,9 @@ namespace Calbevio.F5E_Analysis
         throw new ArgumentException("Parameter Invalid");
       }
 
-      short val = (short)NewValue;
       // Values are written into the pending row at index rows, which only becomes visible once
       // StoreRow is called.
-      dataSetScaledInt[Param.ParamIdent][rows] = (int)val;
+      dataSetScaledInt[Param.ParamIdent][rows] = NewValue;
     }
 
     /// <summary>
