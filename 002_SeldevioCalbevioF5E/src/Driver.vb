@@ -67,8 +67,7 @@ Public Class Driver
   ''' <summary>
   ''' The members have no explicit values, so each one's position is the code sent on the wire,
   ''' starting with CMD_FW_UPGRADE at 0. Inserting, removing or reordering a member changes every
-  ''' later code, and also the literal 31 and 40 that LogoDoProgram and LCDDoProgram expect back
-  ''' in the reply.
+  ''' later code.
   ''' </summary>
   Private Enum F5E_CMD_IDS
     CMD_FW_UPGRADE
@@ -315,7 +314,7 @@ Public Class Driver
           'This works if the length of response is fixed. 
           'First Response should be ACK for all case.
           index = 0
-          ret = (ftBuffer(0) = &H6)
+          ret = (ftBuffer(0) = ACK)
         Else
           ' A longer read holds extra bytes. The scan looks for the position whose next byte
           ' equals the command code and takes the reply from there. If no position matches,
@@ -450,13 +449,13 @@ Public Class Driver
     Dim filesize_LSW As Long = fileSize
 
     'Also sends only ACK , Enter Loader App Mode (for non loader, CMD ID increments version numbe)
-    Dim fwUpgradeSequence1 As String = ChrW(DLE) & ChrW(DLE) & ChrW(6) & ChrW(DLE) & ChrW(DLE) & ChrW(&H15) & ChrW(DLE) & ChrW(DLE)
-    Dim fwUpgradeSequence2 As String = ChrW(DLE) & ChrW(DLE) & ChrW(6) & ChrW(DLE) & ChrW(2) & ChrW(&H15) & ChrW(DLE) & ChrW(DLE)
+    Dim fwUpgradeSequence1 As String = ChrW(DLE) & ChrW(DLE) & ChrW(ACK) & ChrW(DLE) & ChrW(DLE) & ChrW(NAK) & ChrW(DLE) & ChrW(DLE)
+    Dim fwUpgradeSequence2 As String = ChrW(DLE) & ChrW(DLE) & ChrW(ACK) & ChrW(DLE) & ChrW(2) & ChrW(NAK) & ChrW(DLE) & ChrW(DLE)
     buff(0) = &H3A                    'start character
-    buff(1) = 6
-    buff(2) = 6                       'ACK
+    buff(1) = ACK
+    buff(2) = ACK
     buff(3) = DLE
-    buff(4) = 6
+    buff(4) = ACK
     buff(5) = DLE
     ' Bytes 6 to 13 hold the file size as eight uppercase hex digits, most significant first, so
     ' only the low 32 bits are sent. A size of 70000 (0x11170) goes as 00011170.
@@ -485,7 +484,7 @@ Public Class Driver
     rx = ""
     Dim reply As String
     Dim idx As Integer
-    Dim rx6() As Char
+    Dim replyEnd() As Char
     ' rx keeps growing across reads because a sequence may arrive split over several reads.
     While Not done AndAlso System.DateTime.Now < timeout
       Threading.Thread.Sleep(10)
@@ -544,8 +543,8 @@ Public Class Driver
               reply = reply.Replace("+", "")
               reply = reply.Replace("_", "")
               idx = reply.Length
-              rx6 = reply.ToCharArray(idx - 4, 4)
-              done = ((rx6(0) = ChrW(6)) AndAlso (rx6(1) = ChrW(0)) AndAlso (rx6(2) = ChrW(6)) AndAlso (rx6(3) = "="c))
+              replyEnd = reply.ToCharArray(idx - 4, 4)
+              done = ((replyEnd(0) = ChrW(ACK)) AndAlso (replyEnd(1) = ChrW(0)) AndAlso (replyEnd(2) = ChrW(ACK)) AndAlso (replyEnd(3) = "="c))
               Exit While
             End If
           End If
@@ -590,7 +589,7 @@ Public Class Driver
       rx = rx.Replace("_", "")
       idx = rx.Length
       resultChars = rx.ToCharArray(idx - 6, 6)
-      If resultChars(0) = ChrW(DLE) AndAlso resultChars(1) = ChrW(DLE) AndAlso resultChars(2) = ChrW(6) AndAlso resultChars(3) = ChrW(6) AndAlso resultChars(4) = ChrW(DLE) AndAlso resultChars(5) = "-"c Then
+      If resultChars(0) = ChrW(DLE) AndAlso resultChars(1) = ChrW(DLE) AndAlso resultChars(2) = ChrW(ACK) AndAlso resultChars(3) = ChrW(ACK) AndAlso resultChars(4) = ChrW(DLE) AndAlso resultChars(5) = "-"c Then
         result = FW_LOAD_ERRORS.ERROR_OK
       ElseIf resultChars(0) = ChrW(DLE) AndAlso resultChars(1) = ChrW(DLE) AndAlso resultChars(2) = ChrW(NAK) AndAlso resultChars(4) = ChrW(DLE) AndAlso resultChars(5) = "-"c Then
         errorCode = AscW(resultChars(3)) - 48
@@ -744,14 +743,14 @@ Public Class Driver
   Public Function SetPCControl() As Boolean
     Dim ts(3) As Byte   'timestamp byte
     SetPCControl = False
-    If Response(2, 2, F5E_CMD_IDS.CMD_SET_PC_CONTROL, ts, Nothing, 1000, 3) Then
+    If Response(2, 2, F5E_CMD_IDS.CMD_SET_PC_CONTROL, ts, Nothing, 1000, NUM_RETRIES) Then
       SetPCControl = True
     End If
   End Function
   Public Function SetPCScreen() As Boolean
     Dim ts(3) As Byte   'timestamp byte
     SetPCScreen = False
-    If Response(2, 2, F5E_CMD_IDS.CMD_SET_PC_SCREEN, ts, Nothing, 1000, 3) Then
+    If Response(2, 2, F5E_CMD_IDS.CMD_SET_PC_SCREEN, ts, Nothing, 1000, NUM_RETRIES) Then
       SetPCScreen = True
     End If
   End Function
@@ -775,7 +774,7 @@ Public Class Driver
     For i = 0 To text.Length - 1
       datarray(i + 6) = CByte(AscW(text.Chars(i)))
     Next
-    If Response(2, 2, F5E_CMD_IDS.CMD_SET_PC_TEXT, ts, datarray, 1000, 3) Then
+    If Response(2, 2, F5E_CMD_IDS.CMD_SET_PC_TEXT, ts, datarray, 1000, NUM_RETRIES) Then
       SetPCText = True
     End If
   End Function
@@ -784,7 +783,7 @@ Public Class Driver
     Dim datarray(0) As Byte
     SendMacro = False
     datarray(0) = CByte(code)
-    If Response(2, 2, F5E_CMD_IDS.CMD_SET_PC_MACRO, ts, datarray, 1000, 3) Then
+    If Response(2, 2, F5E_CMD_IDS.CMD_SET_PC_MACRO, ts, datarray, 1000, NUM_RETRIES) Then
       SendMacro = True
     End If
   End Function
@@ -798,7 +797,7 @@ Public Class Driver
       datarray(0) = 0
     End If
 
-    If Response(2, 2, F5E_CMD_IDS.CMD_SET_SENSOR_POWER, ts, datarray, 1000, 3) Then
+    If Response(2, 2, F5E_CMD_IDS.CMD_SET_SENSOR_POWER, ts, datarray, 1000, NUM_RETRIES) Then
       SetSensorsPower = True
     End If
 
@@ -820,7 +819,7 @@ Public Class Driver
       datapacketsize = 27
     End If
 
-    If Response(datapacketsize, datapacketsize, F5E_CMD_IDS.CMD_GET_SENSOR_READINGS, val, Nothing, 500, 3) Then
+    If Response(datapacketsize, datapacketsize, F5E_CMD_IDS.CMD_GET_SENSOR_READINGS, val, Nothing, 500, NUM_RETRIES) Then
       If val(2) = CByte(Asc("M")) Then
         OnBattery = False
       Else
@@ -917,7 +916,7 @@ Public Class Driver
     Dim intVal As Integer
     ' Reply is ACK, command, a sign byte ('-' for negative), then a big-endian magnitude. No
     ' reply returns 0, the same as a real zero.
-    If Response(5, 5, F5E_CMD_IDS.CMD_GET_DEWPOINT_AVERAGE, Val, Nothing, 500, 3) Then
+    If Response(5, 5, F5E_CMD_IDS.CMD_GET_DEWPOINT_AVERAGE, Val, Nothing, 500, NUM_RETRIES) Then
       intVal = Val(3) * 256 + Val(4)
     Else
       intVal = 0
@@ -942,7 +941,7 @@ Public Class Driver
     Val(6) = CByte((offset >> 8) And &HFF)
     Val(7) = CByte(offset And &HFF)
 
-    If Response(2, 2, F5E_CMD_IDS.CMD_SET_DEWPOINT_CAL, ts, Val, 1000, 3) Then
+    If Response(2, 2, F5E_CMD_IDS.CMD_SET_DEWPOINT_CAL, ts, Val, 1000, NUM_RETRIES) Then
       SetDewpointCalibration = True
     End If
 
@@ -950,7 +949,7 @@ Public Class Driver
   Public Function ReadFlowPressureAverage() As Integer
     Dim Val(3) As Byte
     Dim intVal As Integer
-    If Response(4, 4, F5E_CMD_IDS.CMD_GET_FLOW_AVERAGE, Val, Nothing, 500, 3) Then
+    If Response(4, 4, F5E_CMD_IDS.CMD_GET_FLOW_AVERAGE, Val, Nothing, 500, NUM_RETRIES) Then
       intVal = Val(2) * 256 + Val(3)
     Else
       intVal = 0
@@ -970,7 +969,7 @@ Public Class Driver
     Val(4) = CByte((offset >> 8) And &HFF)
     Val(5) = CByte(offset And &HFF)
 
-    If Response(2, 2, F5E_CMD_IDS.CMD_SET_FLOW_CAL, ts, Val, 1000, 3) Then
+    If Response(2, 2, F5E_CMD_IDS.CMD_SET_FLOW_CAL, ts, Val, 1000, NUM_RETRIES) Then
       SetFlowCalibration = True
     End If
 
@@ -979,7 +978,7 @@ Public Class Driver
   Public Function ReadCOAverage() As Integer
     Dim Val(3) As Byte
     Dim intVal As Integer
-    If Response(4, 4, F5E_CMD_IDS.CMD_GET_CO_AVERAGE, Val, Nothing, 500, 3) Then
+    If Response(4, 4, F5E_CMD_IDS.CMD_GET_CO_AVERAGE, Val, Nothing, 500, NUM_RETRIES) Then
       intVal = Val(2) * 256 + Val(3)
     Else
       intVal = 0
@@ -990,7 +989,7 @@ Public Class Driver
   Public Function ReadCO2Raw() As Integer
     Dim Val(3) As Byte
     Dim intVal As Integer
-    If Response(4, 4, F5E_CMD_IDS.CMD_GET_CO2_RAW, Val, Nothing, 1000, 3) Then
+    If Response(4, 4, F5E_CMD_IDS.CMD_GET_CO2_RAW, Val, Nothing, 1000, NUM_RETRIES) Then
       intVal = Val(2) * 256 + Val(3)
     Else
       intVal = 0
@@ -1009,7 +1008,7 @@ Public Class Driver
     port2FlowRate = 0
     dewpointSlope = 0
     dewpointOffset = 0
-    If Response(27, 27, F5E_CMD_IDS.CMD_GET_CALIBRATION_PARAMETERS, Val, Nothing, 1000, 3) Then
+    If Response(27, 27, F5E_CMD_IDS.CMD_GET_CALIBRATION_PARAMETERS, Val, Nothing, 1000, NUM_RETRIES) Then
       ' Field widths mirror the Set calls: flow slope 4, flow offset 2, CO slope 2, CO offset 1,
       ' the two port rates 4 each, and dewpoint slope and offset 4 each. That is 25 bytes after
       ' ACK and command. A top byte of 0x80 or more gives a negative 32-bit value, so negative
@@ -1036,7 +1035,7 @@ Public Class Driver
     Val(1) = CByte(slope And &HFF)
     Val(2) = CByte(offset And &HFF)
 
-    If Response(2, 2, F5E_CMD_IDS.CMD_SET_CO_CAL, ts, Val, 1000, 3) Then
+    If Response(2, 2, F5E_CMD_IDS.CMD_SET_CO_CAL, ts, Val, 1000, NUM_RETRIES) Then
       SetCOCalibration = True
     End If
   End Function
@@ -1081,7 +1080,7 @@ Public Class Driver
       Val2(3) = digit + CByte(Asc("0"))
 
     End If
-    If Response(2, 2, F5E_CMD_IDS.CMD_SET_CO2_CAL_AIR, ts, Val2, 1000, 3) Then
+    If Response(2, 2, F5E_CMD_IDS.CMD_SET_CO2_CAL_AIR, ts, Val2, 1000, NUM_RETRIES) Then
       SetCO2Calibration = True
     End If
   End Function
@@ -1109,7 +1108,7 @@ Public Class Driver
     Val(7) = CByte(reading And &HFF)
     Val(8) = CByte((cal_val >> 8) And &HFF)
     Val(9) = CByte(cal_val And &HFF)
-    If Response(2, 2, F5E_CMD_IDS.CMD_ADD_CO2_CAL_RECORD, ts, Val, 1000, 3) Then
+    If Response(2, 2, F5E_CMD_IDS.CMD_ADD_CO2_CAL_RECORD, ts, Val, 1000, NUM_RETRIES) Then
       AddCO2CalRecord = True
     End If
   End Function
@@ -1129,7 +1128,7 @@ Public Class Driver
     ' cal value: 10 bytes, or 11 with a tests-since-cal count on firmware above 126. Since 103 =
     ' 3 + 10*10 and 113 = 3 + 10*11, a reply holds up to ten records. The output arrays must
     ' already have room for numFound entries.
-    If Response(retPacketLength, retPacketLength, F5E_CMD_IDS.CMD_GET_CO2_CAL_RECORDS, Val, Nothing, 1500, 3) Then
+    If Response(retPacketLength, retPacketLength, F5E_CMD_IDS.CMD_GET_CO2_CAL_RECORDS, Val, Nothing, 1500, NUM_RETRIES) Then
       num = Val(2)
       numFound = num
       For i = 0 To num - 1
@@ -1239,7 +1238,7 @@ Public Class Driver
       digit = CByte(expected)
       Val2(7) = digit + CByte(Asc("0"))
     End If
-    If Response(2, 2, F5E_CMD_IDS.CMD_SET_CO2_CAL_FINE, ts, Val2, 1000, 3) Then
+    If Response(2, 2, F5E_CMD_IDS.CMD_SET_CO2_CAL_FINE, ts, Val2, 1000, NUM_RETRIES) Then
       SetCO2CalibrationFine = True
     End If
     ' The sensors are power-cycled with a 500 ms gap whether or not the command was
@@ -1251,7 +1250,7 @@ Public Class Driver
   Public Function SetCalDefaults() As Boolean
     Dim ts(3) As Byte   'timestamp byte
     SetCalDefaults = False
-    If Response(2, 2, F5E_CMD_IDS.CMD_SET_CAL_DEFAULTS, ts, Nothing, 1000, 3) Then
+    If Response(2, 2, F5E_CMD_IDS.CMD_SET_CAL_DEFAULTS, ts, Nothing, 1000, NUM_RETRIES) Then
       SetCalDefaults = True
     End If
   End Function
@@ -1269,7 +1268,7 @@ Public Class Driver
     Val(6) = CByte((port2 >> 8) And &HFF)
     Val(7) = CByte(port2 And &HFF)
 
-    If Response(2, 2, F5E_CMD_IDS.CMD_SET_PORT_CAL, ts, Val, 1000, 3) Then
+    If Response(2, 2, F5E_CMD_IDS.CMD_SET_PORT_CAL, ts, Val, 1000, NUM_RETRIES) Then
       SetPortCalibration = True
     End If
 
@@ -1284,7 +1283,7 @@ Public Class Driver
       Val(0) = 0
     End If
     ' The 100 ms timeout covers the CTS wait and all retries together.
-    If Response(2, 2, F5E_CMD_IDS.CMD_SET_FAN, ts, Val, 100, 3) Then
+    If Response(2, 2, F5E_CMD_IDS.CMD_SET_FAN, ts, Val, 100, NUM_RETRIES) Then
       SetFan = True
     End If
   End Function
@@ -1299,7 +1298,7 @@ Public Class Driver
     Else
       val(1) = 0
     End If
-    If Response(2, 2, F5E_CMD_IDS.CMD_SET_SOLENOIDS, ts, val, 100, 3) Then
+    If Response(2, 2, F5E_CMD_IDS.CMD_SET_SOLENOIDS, ts, val, 100, NUM_RETRIES) Then
       SetSolenoids = True
     End If
   End Function
@@ -1309,7 +1308,7 @@ Public Class Driver
     SetStandards = False
     val(0) = CByte((standards >> 8) And &HFF)
     val(1) = CByte(standards And &HFF)
-    If Response(2, 2, F5E_CMD_IDS.CMD_SET_ALLOWED_STANDARDS, ts, val, 1000, 3) Then
+    If Response(2, 2, F5E_CMD_IDS.CMD_SET_ALLOWED_STANDARDS, ts, val, 1000, NUM_RETRIES) Then
       SetStandards = True
     End If
   End Function
@@ -1323,7 +1322,7 @@ Public Class Driver
     Else
       val(0) = 0
     End If
-    If Response(2, 2, F5E_CMD_IDS.CMD_SET_RELAY, ts, val, 100, 3) Then
+    If Response(2, 2, F5E_CMD_IDS.CMD_SET_RELAY, ts, val, 100, NUM_RETRIES) Then
       SetRelay = True
     End If
   End Function
@@ -1331,7 +1330,7 @@ Public Class Driver
     Dim ts(3) As Byte   ' timestamp byte, which is ignored in this case
     ResetF5E = False
 
-    If Response(2, 2, F5E_CMD_IDS.CMD_RESET, ts, Nothing, 100, 3) Then
+    If Response(2, 2, F5E_CMD_IDS.CMD_RESET, ts, Nothing, 100, NUM_RETRIES) Then
       ResetF5E = True
     End If
   End Function
@@ -1355,7 +1354,7 @@ Public Class Driver
     Val(4) = CByte(MIN)
     Val(5) = CByte(S)
 
-    If Response(2, 2, F5E_CMD_IDS.CMD_SET_DATETIME, ts, Val, 1000, 3) Then
+    If Response(2, 2, F5E_CMD_IDS.CMD_SET_DATETIME, ts, Val, 1000, NUM_RETRIES) Then
       SetDateTime = True
     End If
   End Function
@@ -1380,7 +1379,7 @@ Public Class Driver
     Val(4) = CByte(MIN)
     Val(5) = CByte(S)
 
-    If Response(2, 2, F5E_CMD_IDS.CMD_SET_DATETIME, ts, Val, 1000, 3) Then
+    If Response(2, 2, F5E_CMD_IDS.CMD_SET_DATETIME, ts, Val, 1000, NUM_RETRIES) Then
       SetDateTime = True
     End If
   End Function
@@ -1388,7 +1387,7 @@ Public Class Driver
     Dim ts(3) As Byte   'timestamp byte
     SetCalDate = False
 
-    If Response(2, 2, F5E_CMD_IDS.CMD_SET_CALDATE, ts, Nothing, 1000, 3) Then
+    If Response(2, 2, F5E_CMD_IDS.CMD_SET_CALDATE, ts, Nothing, 1000, NUM_RETRIES) Then
       SetCalDate = True
     End If
   End Function
@@ -1398,7 +1397,7 @@ Public Class Driver
     SetHWVer = False
     Val(0) = CByte(Maj)
     Val(1) = CByte(Min)
-    If Response(2, 2, F5E_CMD_IDS.CMD_SET_HW_VERSION, ts, Val, 1000, 3) Then
+    If Response(2, 2, F5E_CMD_IDS.CMD_SET_HW_VERSION, ts, Val, 1000, NUM_RETRIES) Then
       ' Cached in the same form as ReadHWVersion (4.00 is 400), so LCD programming picks its
       ' path without another read.
       hwVer = Maj * 100 + Min
@@ -1413,7 +1412,7 @@ Public Class Driver
     ' Only the low 16 bits are sent, matching the 16-bit value GetSerial reads back.
     Val(0) = CByte((serial >> 8) And &HFF)
     Val(1) = CByte(serial And &HFF)
-    If Response(2, 2, F5E_CMD_IDS.CMD_SET_SERIAL, ts, Val, 1000, 3) Then
+    If Response(2, 2, F5E_CMD_IDS.CMD_SET_SERIAL, ts, Val, 1000, NUM_RETRIES) Then
       SetSerial = True
     End If
   End Function
@@ -1422,7 +1421,7 @@ Public Class Driver
     Dim Val(3) As Byte
     Dim ret As Integer = 0
     ' LONG_TIMEOUT_MS is 50 ms and bounds all four attempts together.
-    If Response(4, 4, F5E_CMD_IDS.CMD_GET_SERIAL, Val, Nothing, LONG_TIMEOUT_MS, 3) Then
+    If Response(4, 4, F5E_CMD_IDS.CMD_GET_SERIAL, Val, Nothing, LONG_TIMEOUT_MS, NUM_RETRIES) Then
       ret = Val(2) * 256 + Val(3)
     End If
     GetSerial = ret
@@ -1454,7 +1453,7 @@ Public Class Driver
     End If
     Val2(2) = CByte(filter + CInt(Asc("0")))
 
-    If Response(2, 2, F5E_CMD_IDS.CMD_SET_CO2_FILTER, ts, Val2, 1000, 3) Then
+    If Response(2, 2, F5E_CMD_IDS.CMD_SET_CO2_FILTER, ts, Val2, 1000, NUM_RETRIES) Then
       SetCO2Filter = True
     End If
   End Function
@@ -1500,7 +1499,7 @@ Public Class Driver
     End If
     Val2(4) = CByte(zero + CInt(Asc("0")))
 
-    If Response(2, 2, F5E_CMD_IDS.CMD_SET_CO2_MANUAL_ZERO, ts, Val2, 1000, 3) Then
+    If Response(2, 2, F5E_CMD_IDS.CMD_SET_CO2_MANUAL_ZERO, ts, Val2, 1000, NUM_RETRIES) Then
       SetCO2ManualZero = True
     End If
   End Function
@@ -1511,7 +1510,7 @@ Public Class Driver
     SetH2OCode = False
     val(0) = code
 
-    If Response(2, 2, F5E_CMD_IDS.CMD_SET_DEWPOINT_EXTENDED, ts, val, 1000, 3) Then
+    If Response(2, 2, F5E_CMD_IDS.CMD_SET_DEWPOINT_EXTENDED, ts, val, 1000, NUM_RETRIES) Then
       SetH2OCode = True
     End If
   End Function
@@ -1519,7 +1518,7 @@ Public Class Driver
   Public Function GetH2OCode() As Byte
     Dim Val(2) As Byte
     Dim ret As Byte = 0
-    If Response(3, 3, F5E_CMD_IDS.CMD_GET_DEWPOINT_EXTENDED, Val, Nothing, LONG_TIMEOUT_MS, 3) Then
+    If Response(3, 3, F5E_CMD_IDS.CMD_GET_DEWPOINT_EXTENDED, Val, Nothing, LONG_TIMEOUT_MS, NUM_RETRIES) Then
       ret = Val(2)
     End If
     GetH2OCode = ret
@@ -1535,7 +1534,7 @@ Public Class Driver
       val(0) = 0
     End If
 
-    If Response(2, 2, F5E_CMD_IDS.CMD_SET_DEWPOINT_IS_AT_PRESSURE, ts, val, 1000, 3) Then
+    If Response(2, 2, F5E_CMD_IDS.CMD_SET_DEWPOINT_IS_AT_PRESSURE, ts, val, 1000, NUM_RETRIES) Then
       SetDewpointIsAtPressure = True
     End If
   End Function
@@ -1543,7 +1542,7 @@ Public Class Driver
     Dim Val(2) As Byte
     Dim ret As Boolean = False
 
-    If Response(3, 3, F5E_CMD_IDS.CMD_GET_DEWPOINT_IS_AT_PRESSURE, Val, Nothing, LONG_TIMEOUT_MS, 3) Then
+    If Response(3, 3, F5E_CMD_IDS.CMD_GET_DEWPOINT_IS_AT_PRESSURE, Val, Nothing, LONG_TIMEOUT_MS, NUM_RETRIES) Then
       ret = (Val(2) = &H1)
     End If
     GetDewpointIsAtPressure = ret
@@ -1551,7 +1550,7 @@ Public Class Driver
   Public Function GetTotalNumTests() As Integer
     Dim Val(3) As Byte
     Dim ret As Integer = 0
-    If Response(4, 4, F5E_CMD_IDS.CMD_GET_TOTAL_TESTS, Val, Nothing, LONG_TIMEOUT_MS, 3) Then
+    If Response(4, 4, F5E_CMD_IDS.CMD_GET_TOTAL_TESTS, Val, Nothing, LONG_TIMEOUT_MS, NUM_RETRIES) Then
       ret = Val(2) * 256 + Val(3)
     End If
     Return ret
@@ -1561,7 +1560,7 @@ Public Class Driver
     Dim ret As Boolean = False
     ' Only whether the total-tests command is answered with four bytes matters; the count itself
     ' is ignored.
-    If Response(4, 4, F5E_CMD_IDS.CMD_GET_TOTAL_TESTS, Val, Nothing, LONG_TIMEOUT_MS, 3) Then
+    If Response(4, 4, F5E_CMD_IDS.CMD_GET_TOTAL_TESTS, Val, Nothing, LONG_TIMEOUT_MS, NUM_RETRIES) Then
       ret = True
     End If
     Return ret
@@ -1570,7 +1569,7 @@ Public Class Driver
   Public Function GetNumTestsStored() As Integer
     Dim Val(2) As Byte
     Dim ret As Integer = 0
-    If Response(3, 3, F5E_CMD_IDS.CMD_GET_NUM_TESTS_STORED, Val, Nothing, LONG_TIMEOUT_MS, 3) Then
+    If Response(3, 3, F5E_CMD_IDS.CMD_GET_NUM_TESTS_STORED, Val, Nothing, LONG_TIMEOUT_MS, NUM_RETRIES) Then
       ret = Val(2)
     End If
     Return ret
@@ -1581,7 +1580,7 @@ Public Class Driver
     Dim val2(0) As Byte
     ' testNumber goes as one byte, so CByte throws outside 0 to 255.
     val2(0) = CByte(testNumber)
-    If Response(6, 6, F5E_CMD_IDS.CMD_GET_TEST_DATE_TIME, Val, val2, 500, 3) Then
+    If Response(6, 6, F5E_CMD_IDS.CMD_GET_TEST_DATE_TIME, Val, val2, 500, NUM_RETRIES) Then
       testCodedDate = (CInt(Val(2)) << 24) + (CInt(Val(3)) << 16) + (CInt(Val(4)) << 8) + Val(5)
     End If
     ' Four big-endian bytes shown as uppercase hex without leading zeros: 00 01 2A 3B gives
@@ -1593,7 +1592,7 @@ Public Class Driver
     Dim D, M, Y As Integer
     Dim ret As Date = Nothing
 
-    If Response(5, 5, F5E_CMD_IDS.CMD_GET_CALDATE, Val, Nothing, 500, 3) Then
+    If Response(5, 5, F5E_CMD_IDS.CMD_GET_CALDATE, Val, Nothing, 500, NUM_RETRIES) Then
 
       D = Val(2)        'day
       M = Val(3)          'month
@@ -1632,7 +1631,7 @@ Public Class Driver
     If fwVer > 124 Then
       sizeToRead = 57
     End If
-    If Response(sizeToRead, sizeToRead, F5E_CMD_IDS.CMD_GET_TEST_DETAILS, Val, val2, 500, 3) Then
+    If Response(sizeToRead, sizeToRead, F5E_CMD_IDS.CMD_GET_TEST_DETAILS, Val, val2, 500, NUM_RETRIES) Then
       D = Val(2)        'day
       M = Val(3)          'month
       Y = Val(4)        'year-2000
@@ -1766,7 +1765,7 @@ Public Class Driver
 
     ' The reply is 1354 bytes; skipping ACK and command leaves 1352 bytes of bitmap. Returns
     ' Nothing if no reply arrives.
-    ok = Response(1354, 1354, F5E_CMD_IDS.CMD_GET_TEST_LOGO, Val, Nothing, 1000, 3)
+    ok = Response(1354, 1354, F5E_CMD_IDS.CMD_GET_TEST_LOGO, Val, Nothing, 1000, NUM_RETRIES)
     If ok Then
 
       For idx As Integer = 0 To 1351
@@ -1780,7 +1779,7 @@ Public Class Driver
   Public Function ResetTotalNumTests() As Boolean
     Dim Val(3) As Byte
     Dim ok As Boolean = False
-    If Response(2, 2, F5E_CMD_IDS.CMD_RESET_TOTAL_TESTS, Val, Nothing, LONG_TIMEOUT_MS, 3) Then
+    If Response(2, 2, F5E_CMD_IDS.CMD_RESET_TOTAL_TESTS, Val, Nothing, LONG_TIMEOUT_MS, NUM_RETRIES) Then
       ok = True
     End If
     Return ok
@@ -1788,7 +1787,7 @@ Public Class Driver
   Public Function ResetCO2CalRecords() As Boolean
     Dim Val(3) As Byte
     Dim ok As Boolean = False
-    If Response(2, 2, F5E_CMD_IDS.CMD_RESET_CO2_CAL_RECORDS, Val, Nothing, LONG_TIMEOUT_MS, 3) Then
+    If Response(2, 2, F5E_CMD_IDS.CMD_RESET_CO2_CAL_RECORDS, Val, Nothing, LONG_TIMEOUT_MS, NUM_RETRIES) Then
       ok = True
     End If
     Return ok
@@ -1797,7 +1796,7 @@ Public Class Driver
     Dim Val(38) As Byte
     Dim ok As Boolean = False
     Dim u As Integer
-    If Response(39, 39, F5E_CMD_IDS.CMD_READ_CO2_EXTENDED_VALUES, Val, Nothing, 1000, 3) Then
+    If Response(39, 39, F5E_CMD_IDS.CMD_READ_CO2_EXTENDED_VALUES, Val, Nothing, 1000, NUM_RETRIES) Then
       ok = True
       ' Three fixed five-character decimal fields at 4-8, 14-18 and 24-28, e.g. "00412" gives
       ' 412. The characters are not checked to be digits.
@@ -1843,7 +1842,7 @@ Public Class Driver
   Public Function LogoStartProgram() As Boolean
     Dim Val(3) As Byte
     Dim ok As Boolean = False
-    If Response(2, 2, F5E_CMD_IDS.CMD_LOGO_START_WRITE, Val, Nothing, 1000, 3) Then
+    If Response(2, 2, F5E_CMD_IDS.CMD_LOGO_START_WRITE, Val, Nothing, 1000, NUM_RETRIES) Then
       ok = True
     End If
     Return ok
@@ -1876,11 +1875,9 @@ Public Class Driver
     For index = 0 To numBytes - 1
       dBuff(index + 1) = bytes(index)
     Next
-    ' Success also needs the second reply byte to be 31, the position of CMD_LOGO_CONTINUE_WRITE
-    ' in the command enum.
-    If Response(2, 2, F5E_CMD_IDS.CMD_LOGO_CONTINUE_WRITE, Val, dBuff, 1000, 3) Then
+    If Response(2, 2, F5E_CMD_IDS.CMD_LOGO_CONTINUE_WRITE, Val, dBuff, 1000, NUM_RETRIES) Then
       ' Not sure if there should be checks for the OK and returned byte count
-      If Val(0) = 6 AndAlso Val(1) = 31 Then
+      If Val(0) = ACK AndAlso Val(1) = F5E_CMD_IDS.CMD_LOGO_CONTINUE_WRITE Then
         ok = True
       End If
 
@@ -1891,7 +1888,7 @@ Public Class Driver
   Public Function LCDStartProgram() As Boolean
     Dim ts(3) As Byte   ' timestamp byte, which is ignored in this case
     LCDStartProgram = False
-    If Response(2, 2, F5E_CMD_IDS.CMD_LCD_START_PROG, ts, Nothing, 1000, 3) Then
+    If Response(2, 2, F5E_CMD_IDS.CMD_LCD_START_PROG, ts, Nothing, 1000, NUM_RETRIES) Then
       LCDStartProgram = True
     End If
     ' On hardware 4.00 and later the port moves to 230400 baud for the transfer, even if the
@@ -1928,13 +1925,13 @@ Public Class Driver
       If usbDriver.NumInBytes >= 1 Then
         Dim rxdata(usbDriver.NumInBytes - 1) As Byte
         numBytesReturned = CInt(usbDriver.ReadBytes(rxdata))
-        If (numBytesReturned >= 3 AndAlso rxdata(0) = 6 AndAlso rxdata(1) = DLE AndAlso rxdata(2) = 6) Then
+        If (numBytesReturned >= 3 AndAlso rxdata(0) = ACK AndAlso rxdata(1) = DLE AndAlso rxdata(2) = ACK) Then
           System.Console.Write("ok" + ControlChars.CrLf)
           ok = True
         End If
       End If
     Else
-      If Response(2, 2, F5E_CMD_IDS.CMD_LCD_END_PROG, ts, Nothing, 1000, 3) Then
+      If Response(2, 2, F5E_CMD_IDS.CMD_LCD_END_PROG, ts, Nothing, 1000, NUM_RETRIES) Then
         ok = True
       End If
     End If
@@ -2007,11 +2004,9 @@ Public Class Driver
         byteCount += 1
       End While
 
-      ' Success also needs the second reply byte to be 40, the position of CMD_LCD_DO_PROG in
-      ' the command enum.
-      If Response(2, 2, F5E_CMD_IDS.CMD_LCD_DO_PROG, val, val2, 1000, 3) Then
+      If Response(2, 2, F5E_CMD_IDS.CMD_LCD_DO_PROG, val, val2, 1000, NUM_RETRIES) Then
         ' Not sure if there should be checks for the OK and returned byte count
-        If val(0) = 6 AndAlso val(1) = 40 Then
+        If val(0) = ACK AndAlso val(1) = F5E_CMD_IDS.CMD_LCD_DO_PROG Then
           LCDDoProgram = True
         End If
 
@@ -2023,7 +2018,7 @@ Public Class Driver
   Public Function ReadFWVersion() As Integer
     Dim Val(3) As Byte
     Dim ret As Integer = 0
-    If Response(4, 4, F5E_CMD_IDS.CMD_GET_SW_VER, Val, Nothing, LONG_TIMEOUT_MS, 3) Then
+    If Response(4, 4, F5E_CMD_IDS.CMD_GET_SW_VER, Val, Nothing, LONG_TIMEOUT_MS, NUM_RETRIES) Then
       ' Computed as major*100 + minor, so bytes 1 and 25 give 125. A failed read stores 0, which
       ' drops all later calls back to the oldest layouts.
       ret = Val(2) * 100 + Val(3)
@@ -2034,7 +2029,7 @@ Public Class Driver
   Public Function ReadHWVersion() As Integer
     Dim Val(3) As Byte
     Dim ret As Integer = 0
-    If Response(4, 4, F5E_CMD_IDS.CMD_GET_HW_VER, Val, Nothing, LONG_TIMEOUT_MS, 3) Then
+    If Response(4, 4, F5E_CMD_IDS.CMD_GET_HW_VER, Val, Nothing, LONG_TIMEOUT_MS, NUM_RETRIES) Then
       ret = Val(2) * 100 + Val(3)
     End If
     hwVer = ret
@@ -2044,7 +2039,7 @@ Public Class Driver
   Public Function ReadAllowedStandards() As Integer
     Dim Val(3) As Byte
     Dim ret As Integer = 0
-    If Response(4, 4, F5E_CMD_IDS.CMD_GET_ALLOWED_STANDARDS, Val, Nothing, LONG_TIMEOUT_MS, 3) Then
+    If Response(4, 4, F5E_CMD_IDS.CMD_GET_ALLOWED_STANDARDS, Val, Nothing, LONG_TIMEOUT_MS, NUM_RETRIES) Then
       ret = Val(2) * 256 + Val(3)
     End If
     Return ret
@@ -2173,7 +2168,7 @@ Public Class Driver
 
     index = 2
     ' should be ok as the command is checked / re-tried automatically
-    If Response(datalen, datalen, F5E_CMD_IDS.CMD_ONLINE_OPTIONS_READ, retPacket, Nothing, 500, 3) Then
+    If Response(datalen, datalen, F5E_CMD_IDS.CMD_ONLINE_OPTIONS_READ, retPacket, Nothing, 500, NUM_RETRIES) Then
       ' From index 2 the reply holds configured, standard, mains warning and holdoff, then three
       ' 16-bit times, a 32-bit reminder interval, two 16-bit workday times and six flag bytes.
       ' Two 31-byte socket blocks follow, then the gas limits and the dewpoint limits.
@@ -2520,9 +2515,9 @@ Public Class Driver
       index += 1
     End If
 
-    If Response(2, 2, F5E_CMD_IDS.CMD_ONLINE_OPTIONS_WRITE, ts, val, 1000, 3) Then
-      ' Besides the ACK, the second reply byte must be 43.
-      If ts(0) = &H6 AndAlso ts(1) = 43 Then
+    If Response(2, 2, F5E_CMD_IDS.CMD_ONLINE_OPTIONS_WRITE, ts, val, 1000, NUM_RETRIES) Then
+      ' Besides the ACK, the second reply byte must echo the command.
+      If ts(0) = ACK AndAlso ts(1) = F5E_CMD_IDS.CMD_ONLINE_OPTIONS_WRITE Then
         Return True
       Else
         Return False
@@ -2536,10 +2531,10 @@ Public Class Driver
   Public Function TestMMC() As Boolean
     Dim val(2) As Byte
     Dim ok As Boolean = False
-    If Response(3, 3, F5E_CMD_IDS.CMD_TEST_MMC, val, Nothing, 1000, 3) Then
+    If Response(3, 3, F5E_CMD_IDS.CMD_TEST_MMC, val, Nothing, 1000, NUM_RETRIES) Then
       ' A three-byte reply whose third byte is ACK is a pass; any other byte, or no reply, is a
       ' fail.
-      ok = (val(2) = &H6)
+      ok = (val(2) = ACK)
     End If
     Return ok
   End Function
@@ -2551,8 +2546,8 @@ Public Class Driver
     Dim t0 As Date = System.DateTime.Now
     ' The third reply byte must be ACK. The sensors are then power-cycled with a 500 ms gap
     ' whether or not it was.
-    If Response(3, 3, F5E_CMD_IDS.CMD_RESET_CO2_SENSOR, ts, Nothing, 2000, 3) Then
-      ok = (ts(2) = &H6)
+    If Response(3, 3, F5E_CMD_IDS.CMD_RESET_CO2_SENSOR, ts, Nothing, 2000, NUM_RETRIES) Then
+      ok = (ts(2) = ACK)
     End If
     Dim t1 As Date = System.DateTime.Now
     SetSensorsPower(False)
@@ -2571,7 +2566,7 @@ Public Class Driver
       System.Threading.Thread.Sleep(1500)
       ' Up to three tries, each after a 1.5 s pause. 137 characters of text start after ACK and
       ' command. str stays "Failed" when every try fails.
-      If Response(141, 141, F5E_CMD_IDS.CMD_GET_COZIR_INFO, ts, Nothing, 2000, 3) Then
+      If Response(141, 141, F5E_CMD_IDS.CMD_GET_COZIR_INFO, ts, Nothing, 2000, NUM_RETRIES) Then
         str = Encoding.UTF8.GetString(ts, 2, 137)
         ok = True
         Exit For
@@ -2597,7 +2592,7 @@ Public Class Driver
     For i As Integer = 0 To 2
       str = "Failed"
       System.Threading.Thread.Sleep(1500)
-      If Response(141, 141, F5E_CMD_IDS.CMD_GET_COZIR_INFO, ts, Nothing, 2000, 3) Then
+      If Response(141, 141, F5E_CMD_IDS.CMD_GET_COZIR_INFO, ts, Nothing, 2000, NUM_RETRIES) Then
         str = Encoding.UTF8.GetString(ts, 2, 137)
         str = str.TrimEnd(New Char() {" "c})
 
@@ -2653,7 +2648,7 @@ Public Class Driver
     dataSet(1) = CByte((co2Zero >> 16) And &HFF)
     dataSet(2) = CByte((co2Zero >> 8) And &HFF)
     dataSet(3) = CByte(co2Zero And &HFF)
-    If Not Response(2, 2, F5E_CMD_IDS.CMD_SET_CO2_ZERO, ts, dataSet, 1500, 3) Then
+    If Not Response(2, 2, F5E_CMD_IDS.CMD_SET_CO2_ZERO, ts, dataSet, 1500, NUM_RETRIES) Then
       ok = False
     End If
 
@@ -2663,7 +2658,7 @@ Public Class Driver
       dataSet(1) = CByte((co2Span >> 16) And &HFF)
       dataSet(2) = CByte((co2Span >> 8) And &HFF)
       dataSet(3) = CByte(co2Span And &HFF)
-      If Not Response(2, 2, F5E_CMD_IDS.CMD_SET_CO2_SPAN, ts, dataSet, 1500, 3) Then
+      If Not Response(2, 2, F5E_CMD_IDS.CMD_SET_CO2_SPAN, ts, dataSet, 1500, NUM_RETRIES) Then
         ok = False
       End If
     End If
@@ -2673,7 +2668,7 @@ Public Class Driver
       System.Threading.Thread.Sleep(500)
       dataTemp(0) = CByte((co2Temp >> 8) And &HFF)
       dataTemp(1) = CByte(co2Temp And &HFF)
-      If Not Response(2, 2, F5E_CMD_IDS.CMD_SET_CO2_TEMP, ts, dataTemp, 1500, 3) Then
+      If Not Response(2, 2, F5E_CMD_IDS.CMD_SET_CO2_TEMP, ts, dataTemp, 1500, NUM_RETRIES) Then
         ok = False
       End If
     End If
@@ -2686,8 +2681,8 @@ Public Class Driver
   Public Function CheckCO2AutoCalDisabled() As Boolean
     Dim val(2) As Byte
     Dim ok As Boolean = False
-    If Response(3, 3, F5E_CMD_IDS.CMD_TEST_CO2_AUTO_CAL_DISABLED, val, Nothing, 1000, 3) Then
-      ok = (val(2) = &H6)
+    If Response(3, 3, F5E_CMD_IDS.CMD_TEST_CO2_AUTO_CAL_DISABLED, val, Nothing, 1000, NUM_RETRIES) Then
+      ok = (val(2) = ACK)
     End If
     Return ok
   End Function
@@ -2698,7 +2693,7 @@ Public Class Driver
     Dim ts(3) As Byte   ' timestamp byte, which is ignored in this case
     Dim ok As Boolean = False
 
-    If Response(2, 2, F5E_CMD_IDS.CMD_RTCC_CAL_ON, ts, Nothing, LONG_TIMEOUT_MS, 3) Then
+    If Response(2, 2, F5E_CMD_IDS.CMD_RTCC_CAL_ON, ts, Nothing, LONG_TIMEOUT_MS, NUM_RETRIES) Then
       ok = True
     End If
     Return ok
@@ -2711,7 +2706,7 @@ Public Class Driver
     Dim ts(3) As Byte   ' timestamp byte, which is ignored in this case
     Dim ok As Boolean = False
 
-    If Response(2, 2, F5E_CMD_IDS.CMD_RTCC_CAL_OFF, ts, Nothing, LONG_TIMEOUT_MS, 3) Then
+    If Response(2, 2, F5E_CMD_IDS.CMD_RTCC_CAL_OFF, ts, Nothing, LONG_TIMEOUT_MS, NUM_RETRIES) Then
       ok = True
     End If
     Return ok
@@ -2727,7 +2722,7 @@ Public Class Driver
     ' A signed value is passed as its byte, so -3 is sent as 253.
     val(0) = cal
 
-    If Response(2, 2, F5E_CMD_IDS.CMD_RTCC_CAL_SET, ts, val, 1000, 3) Then
+    If Response(2, 2, F5E_CMD_IDS.CMD_RTCC_CAL_SET, ts, val, 1000, NUM_RETRIES) Then
       ok = True
     End If
     Return ok
